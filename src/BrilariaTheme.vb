@@ -69,11 +69,11 @@ Public Class BrilariaTheme
                 ' "ButtonHoverBackColor".
                 Dim key As String = appNode.Name & attr.Name
 
-                ' Add throws on a duplicate key. That failure is reported as a BrilariaException
+                ' Add throws on a duplicate key. That failure is reported as a DavException
                 ' naming the attribute.
                 ColorDictionary.Add(key, c)
             Catch ex As Exception
-                Throw New BrilariaException("Problem with " & attr.Name & " attribute in " & appNode.Name & " node." & Environment.NewLine & ex.Message)
+                Throw New DavException("Problem with " & attr.Name & " attribute in " & appNode.Name & " node." & Environment.NewLine & ex.Message)
             End Try
         Next
 
@@ -88,7 +88,7 @@ Public Class BrilariaTheme
 
                     ColorDictionary.Add(key, c)
                 Catch ex As Exception
-                    Throw New BrilariaException("Problem with " & attr.Name & " attribute in " & node.Name & " node.")
+                    Throw New DavException("Problem with " & attr.Name & " attribute in " & node.Name & " node.")
                 End Try
             Next
         Next
@@ -103,7 +103,7 @@ Public Class BrilariaTheme
                 Dim key = subnode.Name
                 ColorDictionary.Add(key, c)
             Catch ex As Exception
-                Throw New BrilariaException("Problem with " & subnode.Name & " attribute in " & addColorsNode.Name & " node.")
+                Throw New DavException("Problem with " & subnode.Name & " attribute in " & addColorsNode.Name & " node.")
             End Try
         Next
 

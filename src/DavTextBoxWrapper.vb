@@ -5,13 +5,13 @@ Imports System.Drawing.Drawing2D
 ''' </summary>
 Public Class DavTextBoxWrapper
     Inherits Panel
-    Private m_UITheme As DavTheme = DavTheme.Instance
+    Private m_UITheme As BrilariaTheme = BrilariaTheme.Instance
     Private Property FillColor As Color
 
     Public Sub New()
         MyBase.New()
-        FillColor = DavTheme.Instance.GetColor(Of TextBox)("BackColor")
-        Me.BackColor = DavTheme.Instance.GetColor(Of Form)("BackColor")
+        FillColor = BrilariaTheme.Instance.GetColor(Of TextBox)("BackColor")
+        Me.BackColor = BrilariaTheme.Instance.GetColor(Of Form)("BackColor")
     End Sub
 
     Public Overloads Sub Add(ByVal textbox As TextBox)
@@ -111,7 +111,7 @@ Public Class DavTextBoxWrapper
     Private Sub VisibleChangedTB(ByVal sender As Object, ByVal e As EventArgs)
         Dim tb As TextBox = CType(sender, TextBox)
         ' While the box is hidden, the fill takes the form colour so the wrapper looks empty.
-        Dim newColor = If(tb.Visible, tb.BackColor, DavTheme.Instance.GetColor(Of Form)("BackColor"))
+        Dim newColor = If(tb.Visible, tb.BackColor, BrilariaTheme.Instance.GetColor(Of Form)("BackColor"))
         If newColor <> FillColor Then
             FillColor = newColor
             Me.Invalidate()

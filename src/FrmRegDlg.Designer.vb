@@ -15,7 +15,7 @@ Partial Public Class FrmRegDlg
 
     Private components As System.ComponentModel.IContainer
 
-    Friend WithEvents GroupBox1 As DavGroupBox
+    Friend WithEvents GroupBox1 As BrilariaGroupBox
     Friend WithEvents CopyCodeNumberButton As Button
     Friend WithEvents Code3 As TextBox
     Friend WithEvents Code2 As TextBox
@@ -23,31 +23,31 @@ Partial Public Class FrmRegDlg
     Friend WithEvents Code1 As TextBox
     Friend WithEvents BCancel As Button
     Friend WithEvents BOk As Button
-    Friend WithEvents Label9 As DavLabel
+    Friend WithEvents Label9 As BrilariaLabel
     Friend WithEvents Serial4 As TextBox
     Friend WithEvents Serial3 As TextBox
     Friend WithEvents Serial2 As TextBox
     Friend WithEvents Serial1 As TextBox
-    Friend WithEvents Label4 As DavLabel
-    Friend WithEvents Label8 As DavLabel
-    Friend WithEvents Label7 As DavLabel
-    Friend WithEvents Label6 As DavLabel
-    Friend WithEvents Label5 As DavLabel
-    Friend WithEvents Label3 As DavLabel
-    Friend WithEvents Label2 As DavLabel
+    Friend WithEvents Label4 As BrilariaLabel
+    Friend WithEvents Label8 As BrilariaLabel
+    Friend WithEvents Label7 As BrilariaLabel
+    Friend WithEvents Label6 As BrilariaLabel
+    Friend WithEvents Label5 As BrilariaLabel
+    Friend WithEvents Label3 As BrilariaLabel
+    Friend WithEvents Label2 As BrilariaLabel
     Friend WithEvents CopyFingerprintButton As Button
     Friend WithEvents FingerprintBox As TextBox
-    Friend WithEvents Label15 As DavLabel
+    Friend WithEvents Label15 As BrilariaLabel
 
     'NOTA: la procedura che segue è richiesta da Progettazione Windows Form
     'Può essere modificata in Progettazione Windows Form.  
     'Non modificarla nell'editor del codice.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmRegDlg))
-        Me.GroupBox1 = New LicensingDialog.DavGroupBox()
+        Me.GroupBox1 = New LicensingDialog.BrilariaGroupBox()
         Me.CopyFingerprintButton = New System.Windows.Forms.Button()
         Me.FingerprintBox = New System.Windows.Forms.TextBox()
-        Me.Label15 = New LicensingDialog.DavLabel()
+        Me.Label15 = New LicensingDialog.BrilariaLabel()
         Me.CopyCodeNumberButton = New System.Windows.Forms.Button()
         Me.Code3 = New System.Windows.Forms.TextBox()
         Me.Code2 = New System.Windows.Forms.TextBox()
@@ -55,18 +55,18 @@ Partial Public Class FrmRegDlg
         Me.Code1 = New System.Windows.Forms.TextBox()
         Me.BCancel = New System.Windows.Forms.Button()
         Me.BOk = New System.Windows.Forms.Button()
-        Me.Label9 = New LicensingDialog.DavLabel()
+        Me.Label9 = New LicensingDialog.BrilariaLabel()
         Me.Serial4 = New System.Windows.Forms.TextBox()
         Me.Serial3 = New System.Windows.Forms.TextBox()
         Me.Serial2 = New System.Windows.Forms.TextBox()
         Me.Serial1 = New System.Windows.Forms.TextBox()
-        Me.Label4 = New LicensingDialog.DavLabel()
-        Me.Label8 = New LicensingDialog.DavLabel()
-        Me.Label7 = New LicensingDialog.DavLabel()
-        Me.Label6 = New LicensingDialog.DavLabel()
-        Me.Label5 = New LicensingDialog.DavLabel()
-        Me.Label3 = New LicensingDialog.DavLabel()
-        Me.Label2 = New LicensingDialog.DavLabel()
+        Me.Label4 = New LicensingDialog.BrilariaLabel()
+        Me.Label8 = New LicensingDialog.BrilariaLabel()
+        Me.Label7 = New LicensingDialog.BrilariaLabel()
+        Me.Label6 = New LicensingDialog.BrilariaLabel()
+        Me.Label5 = New LicensingDialog.BrilariaLabel()
+        Me.Label3 = New LicensingDialog.BrilariaLabel()
+        Me.Label2 = New LicensingDialog.BrilariaLabel()
         Me.GroupBox1.SuspendLayout()
         Me.SuspendLayout()
         '

@@ -14,7 +14,8 @@ Public Class FrmSerial
 
     Public Declare Auto Function getSendCode Lib ".\LicenseLib.dll" (ByRef TriggerNumber As String) As String
 
-    Public Declare Auto Function checkFirstValidity Lib ".\LicenseLib.dll" (ByRef TriggerNumber As String) As Int16
+    ' TriggerNumber goes as a BSTR, as Auto gives on Windows NT; Mono does not marshal Auto's TBStr.
+    Public Declare Auto Function checkFirstValidity Lib ".\LicenseLib.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.BStr)> ByRef TriggerNumber As String) As Int16
 
     Public Declare Auto Function getDBFingerPrint Lib ".\LicenseLib.dll" () As String
 

@@ -118,13 +118,13 @@ Public Class SplitButton
             ' DirectCast throws.
             Select Case DirectCast(Tag, String)
                 Case "MouseOver"
-                    l_ForeColor = DavTheme.Instance.GetColor(Of Button)("HoverForeColor")
+                    l_ForeColor = BrilariaTheme.Instance.GetColor(Of Button)("HoverForeColor")
                 Case "MouseDown"
-                    l_ForeColor = DavTheme.Instance.GetColor(Of Button)("ClickForeColor")
+                    l_ForeColor = BrilariaTheme.Instance.GetColor(Of Button)("ClickForeColor")
                 Case "Disable"
-                    l_ForeColor = DavTheme.Instance.GetColor(Of Button)("DisabledForeColor")
+                    l_ForeColor = BrilariaTheme.Instance.GetColor(Of Button)("DisabledForeColor")
                 Case Else
-                    l_ForeColor = DavTheme.Instance.GetColor(Of Button)("ForeColor")
+                    l_ForeColor = BrilariaTheme.Instance.GetColor(Of Button)("ForeColor")
             End Select
 
             Return l_ForeColor

@@ -17,8 +17,8 @@ Partial Class frmException
     Friend WithEvents Button1 As System.Windows.Forms.Button
     Friend WithEvents Button2 As System.Windows.Forms.Button
     Friend WithEvents Button3 As System.Windows.Forms.Button
-    Friend WithEvents GroupBox1 As DavGroupBox
-    Friend WithEvents ErrorMsg As DavLabel
+    Friend WithEvents GroupBox1 As BrilariaGroupBox
+    Friend WithEvents ErrorMsg As BrilariaLabel
     Friend WithEvents TextBoxDetalles As System.Windows.Forms.TextBox
     Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
     'Required by the Windows Form Designer
@@ -30,8 +30,8 @@ Partial Class frmException
         Me.Button1 = New System.Windows.Forms.Button()
         Me.Button2 = New System.Windows.Forms.Button()
         Me.Button3 = New System.Windows.Forms.Button()
-        Me.GroupBox1 = New DavGroupBox()
-        Me.ErrorMsg = New DavLabel()
+        Me.GroupBox1 = New BrilariaGroupBox()
+        Me.ErrorMsg = New BrilariaLabel()
         Me.TextBoxDetalles = New System.Windows.Forms.TextBox()
         Me.PictureBox1 = New System.Windows.Forms.PictureBox()
         Me.GroupBox1.SuspendLayout()

@@ -20,11 +20,12 @@ Module vbInterface
 
     'Form
     Private Const cFormBorderWidth As Integer = 3
+    Private Const cTitleHeight As Integer = 30
     ''' <summary>
     ''' The form colour is read once when the module loads. FormatForm rereads it, so panels, tabs
     ''' and trackbars formatted later use the theme value current at that call.
     ''' </summary>
-    Private m_UITheme As DavTheme = DavTheme.Instance
+    Private m_UITheme As BrilariaTheme = BrilariaTheme.Instance
     Private m_sFontName As String = "Trebuchet MS" ' Form Font
     Private m_cFormColor As Color = m_UITheme.GetColor(Of Form)("BackColor") ' Form Color
     Private Const m_cFormRadius As Integer = 12
@@ -510,12 +511,12 @@ Module vbInterface
             Dim p = CType(ctl, Panel)
             FormatPanel(p)
             ctl = p
-        ElseIf type.Name = GetType(ListView).Name OrElse type.Name = GetType(DavListView).Name Then
+        ElseIf type.Name = GetType(ListView).Name OrElse type.Name = GetType(BrilariaListView).Name Then
             Dim lv = CType(ctl, ListView)
             FormatListView(lv)
             ctl = lv
-        ElseIf type.Name = GetType(DavLabel).Name Then
-            Dim l As DavLabel = CType(ctl, DavLabel)
+        ElseIf type.Name = GetType(BrilariaLabel).Name Then
+            Dim l As BrilariaLabel = CType(ctl, BrilariaLabel)
             FormatDavLabel(l)
             ctl = l
         ElseIf type.Name = GetType(Label).Name Then
@@ -530,8 +531,8 @@ Module vbInterface
             Dim cb = CType(ctl, CheckBox)
             FormatCheckBox(cb)
             ctl = cb
-        ElseIf type.Name = GetType(DavCheckBox).Name Then
-            Dim cb = CType(ctl, DavCheckBox)
+        ElseIf type.Name = GetType(BrilariaCheckBox).Name Then
+            Dim cb = CType(ctl, BrilariaCheckBox)
             FormatDavCheckBox(cb)
             ctl = cb
         ElseIf type.Name = GetType(MonthCalendar).Name Then
@@ -566,19 +567,19 @@ Module vbInterface
             Dim tc = CType(ctl, TabControl)
             FormatTabControl(tc)
             ctl = tc
-        ElseIf type.Name = GetType(DavTabControl).Name Then
+        ElseIf type.Name = GetType(BrilariaTabControl).Name Then
             Dim tc = CType(ctl, TabControl)
             FormatTabControl(tc)
         ElseIf type.Name = GetType(TrackBar).Name Then
             Dim tb = CType(ctl, TrackBar)
             FormatTrackBar(tb)
             ctl = tb
-        ElseIf type.Name = GetType(DavGroupBox).Name Then
-            Dim gb = CType(ctl, DavGroupBox)
+        ElseIf type.Name = GetType(BrilariaGroupBox).Name Then
+            Dim gb = CType(ctl, BrilariaGroupBox)
             FormatDavGroupBox(gb)
             ctl = gb
         ElseIf type.Name = GetType(GroupBox).Name Then
-            Dim gb = CType(ctl, DavGroupBox)
+            Dim gb = CType(ctl, BrilariaGroupBox)
             FormatGroupBox(gb)
             ctl = gb
         ElseIf type.Name = GetType(SplitContainer).Name Then
@@ -834,6 +835,32 @@ Module vbInterface
     End Sub
 #End Region 'Move Form
 
+    ''' <summary>
+    ''' The bar is a header label painted by DrawHeader, holding the toolbar icons and, on top, the
+    ''' transparent "titleName" label with the form's Text and fPicture. Both drag the form. The form
+    ''' grows by the bar's height and its controls move below it.
+    ''' </summary>
+    Public Sub AddFormTitle(Of T As Form)(ByRef f As T, resize As Boolean, toolbar As ToolBar, fPicture As Image)
+        Dim header As New Label With {.Name = "header", .Location = New Point(0, 0),
+            .Size = New Size(f.ClientSize.Width, cTitleHeight), .Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right}
+        Dim title As New Label With {.Name = "titleName", .Text = f.Text, .Image = fPicture, .Dock = DockStyle.Fill,
+            .ImageAlign = ContentAlignment.MiddleLeft, .TextAlign = ContentAlignment.MiddleCenter, .BackColor = Color.Transparent,
+            .ForeColor = m_UITheme.GetColor(Of Header)("ForeColor"), .Font = New Font(m_sFontName, 10, FontStyle.Bold)}
+        AddHandler header.Paint, AddressOf DrawHeader
+        For Each l As Label In {header, title}
+            AddHandler l.MouseDown, AddressOf getMouseOffsetControl
+            AddHandler l.MouseMove, AddressOf MouseMoveControl
+            AddHandler l.MouseUp, AddressOf stopFormDrag
+            If resize Then AddHandler l.DoubleClick, AddressOf RestoreDoubleClick
+        Next
+        AddTitleToolBar(header, toolbar)
+        header.Controls.Add(title)
+
+        f.Height += cTitleHeight
+        MoveControlsDown(f, cTitleHeight)
+        f.Controls.Add(header)
+    End Sub
+
     'Move Controls after adding title bar
     Private Sub MoveControlsDown(f As Form, distance As Integer)
         For Each sender As Control In f.Controls
@@ -1028,9 +1055,9 @@ Module vbInterface
 
     Public Sub FormatDavRadioButton(ByRef rb As DavRadioButton)
         rb.FlatStyle = FlatStyle.Flat
-        rb.BackColor = m_UITheme.GetColor(Of DavLabel)("BackColor")
-        rb.ForeColor = m_UITheme.GetColor(Of DavLabel)("ForeColor")
-        rb.DisabledColor = m_UITheme.GetColor(Of DavLabel)("DisabledForeColor")
+        rb.BackColor = m_UITheme.GetColor(Of BrilariaLabel)("BackColor")
+        rb.ForeColor = m_UITheme.GetColor(Of BrilariaLabel)("ForeColor")
+        rb.DisabledColor = m_UITheme.GetColor(Of BrilariaLabel)("DisabledForeColor")
     End Sub
 
 #End Region
@@ -1055,11 +1082,11 @@ Module vbInterface
         End If
     End Sub
 
-    Public Sub FormatDavLabel(ByRef l As DavLabel)
+    Public Sub FormatDavLabel(ByRef l As BrilariaLabel)
         'no event needed, use control default events
-        l.BackColor = m_UITheme.GetColor(Of DavLabel)("BackColor")
-        l.ForeColor = m_UITheme.GetColor(Of DavLabel)("ForeColor")
-        l.DisabledColor = m_UITheme.GetColor(Of DavLabel)("DisabledForeColor")
+        l.BackColor = m_UITheme.GetColor(Of BrilariaLabel)("BackColor")
+        l.ForeColor = m_UITheme.GetColor(Of BrilariaLabel)("ForeColor")
+        l.DisabledColor = m_UITheme.GetColor(Of BrilariaLabel)("DisabledForeColor")
     End Sub
 
 #End Region
@@ -1106,16 +1133,16 @@ Module vbInterface
         End With
     End Sub
 
-    Public Sub FormatDavCheckBox(ByRef cb As DavCheckBox)
+    Public Sub FormatDavCheckBox(ByRef cb As BrilariaCheckBox)
         With cb
-            Dim backColor As Color = m_UITheme.GetColor(Of DavLabel)("BackColor")
-            .BackColor = m_UITheme.GetColor(Of DavLabel)("BackColor")
+            Dim backColor As Color = m_UITheme.GetColor(Of BrilariaLabel)("BackColor")
+            .BackColor = m_UITheme.GetColor(Of BrilariaLabel)("BackColor")
             .FlatAppearance.CheckedBackColor = backColor
             .FlatAppearance.MouseDownBackColor = backColor
             .FlatAppearance.MouseOverBackColor = backColor
             .FlatStyle = FlatStyle.Standard
-            .ForeColor = m_UITheme.GetColor(Of DavLabel)("ForeColor")
-            .DisabledColor = m_UITheme.GetColor(Of DavLabel)("DisabledForeColor")
+            .ForeColor = m_UITheme.GetColor(Of BrilariaLabel)("ForeColor")
+            .DisabledColor = m_UITheme.GetColor(Of BrilariaLabel)("DisabledForeColor")
         End With
     End Sub
 
@@ -1141,7 +1168,7 @@ Module vbInterface
 #Region "NumericUpDowns"
 
     Public Sub FormatNumericUpDown(ByVal nud As NumericUpDown)
-        Dim wrap As New DavNumericUpDownWrapper
+        Dim wrap As New BrilariaNumericUpDownWrapper
         ' The parent is read before wrap.Add, so the wrapper is added to the control's original
         ' container. A control with no parent makes the last line throw.
         Dim parent As Control = nud.Parent
@@ -1326,7 +1353,7 @@ Module vbInterface
     ''' <summary>
     ''' Applies style to a GroupBox control
     ''' </summary>
-    Public Sub FormatGroupBox(ByRef gb As DavGroupBox)
+    Public Sub FormatGroupBox(ByRef gb As BrilariaGroupBox)
         With gb
             .BackColor = m_UITheme.GetColor(Of GroupBox)("BackColor")
             .ForeColor = m_UITheme.GetColor(Of GroupBox)("ForeColor")
@@ -1337,11 +1364,11 @@ Module vbInterface
         End With
     End Sub
 
-    Public Sub FormatDavGroupBox(ByRef gb As DavGroupBox)
+    Public Sub FormatDavGroupBox(ByRef gb As BrilariaGroupBox)
         With gb
-            .BackColor = m_UITheme.GetColor(Of DavGroupBox)("BackColor")
-            .ForeColor = m_UITheme.GetColor(Of DavGroupBox)("ForeColor")
-            .BorderColor = m_UITheme.GetColor(Of DavGroupBox)("BorderColor")
+            .BackColor = m_UITheme.GetColor(Of BrilariaGroupBox)("BackColor")
+            .ForeColor = m_UITheme.GetColor(Of BrilariaGroupBox)("ForeColor")
+            .BorderColor = m_UITheme.GetColor(Of BrilariaGroupBox)("BorderColor")
 
             Dim ctlarr() As Control = gb.Controls.OfType(Of Control)().ToArray()
             For Each ctl As Control In ctlarr
@@ -1420,17 +1447,17 @@ Module vbInterface
         ' True selects the OK colours, False the Wrong colours, both from the "HighlightedText"
         ' theme section.
         If ApplyOrNot Then
-            bk = DavTheme.Instance.GetColor("HighlightedText", "OKBackColor")
-            fg = DavTheme.Instance.GetColor("HighlightedText", "OKForeColor")
+            bk = BrilariaTheme.Instance.GetColor("HighlightedText", "OKBackColor")
+            fg = BrilariaTheme.Instance.GetColor("HighlightedText", "OKForeColor")
         Else
-            bk = DavTheme.Instance.GetColor("HighlightedText", "WrongBackColor")
-            fg = DavTheme.Instance.GetColor("HighlightedText", "WrongForeColor")
+            bk = BrilariaTheme.Instance.GetColor("HighlightedText", "WrongBackColor")
+            fg = BrilariaTheme.Instance.GetColor("HighlightedText", "WrongForeColor")
         End If
 
         ' The exact type is compared, so a subclass of the wrapper takes the BackColor path. The
         ' wrapper shows its colour through FillColor.
-        If Resource.GetType Is GetType(DavNumericUpDownWrapper) Then
-            Dim view As DavNumericUpDownWrapper = TryCast(Resource, DavNumericUpDownWrapper)
+        If Resource.GetType Is GetType(BrilariaNumericUpDownWrapper) Then
+            Dim view As BrilariaNumericUpDownWrapper = TryCast(Resource, BrilariaNumericUpDownWrapper)
             view.FillColor = bk
             Resource = view
         Else

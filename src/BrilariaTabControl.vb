@@ -3,14 +3,14 @@ Imports System.Drawing.Drawing2D
 Imports System.Drawing.Text
 
 <System.Drawing.ToolboxBitmap(GetType(System.Windows.Forms.TabControl))> _
-Public Class DavTabControl
+Public Class BrilariaTabControl
     Inherits TabControl
 
     ''' <summary>
     ''' ThemeChanged is hooked only in the UITheme setter, so this default theme's changes do not
     ''' invalidate the control.
     ''' </summary>
-    Private m_UITheme As DavTheme = DavTheme.Instance
+    Private m_UITheme As BrilariaTheme = BrilariaTheme.Instance
     Dim _BackImage As Bitmap
     Dim _BackBuffer As Bitmap
     Dim _BackBufferGraphics As Graphics
@@ -121,7 +121,7 @@ Public Class DavTabControl
     Private Sub DrawTabPage(ByVal index As Integer, ByVal graphics As Graphics)
         graphics.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.HighSpeed
         Using path As GraphicsPath = GetTabPageBorder(index)
-            graphics.FillPath(New SolidBrush(m_UITheme.GetColor(Of DavTabControl)("BackColor")), path)
+            graphics.FillPath(New SolidBrush(m_UITheme.GetColor(Of BrilariaTabControl)("BackColor")), path)
             DrawTab(index, graphics)
             DrawTabText(index, graphics)
             DrawTabBorder(path, index, graphics)
@@ -328,7 +328,7 @@ Public Class DavTabControl
     Private Sub DrawTab(ByVal index As Integer, ByVal tabGraphics As Graphics)
 
         Using path As GraphicsPath = GetTabBorder(index)
-            Using tabBrush As Brush = New SolidBrush(m_UITheme.GetColor(Of DavTabControl)("BackColor"))
+            Using tabBrush As Brush = New SolidBrush(m_UITheme.GetColor(Of BrilariaTabControl)("BackColor"))
                 tabGraphics.FillPath(tabBrush, path)
             End Using
         End Using
@@ -359,13 +359,13 @@ Public Class DavTabControl
         ' normal.
         Dim textColor As Color
         If Me.SelectedIndex = index Then
-            textColor = Me.UITheme.GetColor(Of DavTabControl)("ClickColor")
+            textColor = Me.UITheme.GetColor(Of BrilariaTabControl)("ClickColor")
         Else
             If Me.TabPages(index).Enabled Then
                 If Me.HotTrack AndAlso index = Me.ActiveIndex AndAlso index <> Me.SelectedIndex Then
-                    textColor = Me.UITheme.GetColor(Of DavTabControl)("HoverColor")
+                    textColor = Me.UITheme.GetColor(Of BrilariaTabControl)("HoverColor")
                 Else
-                    textColor = Me.UITheme.GetColor(Of DavTabControl)("ForeColor")
+                    textColor = Me.UITheme.GetColor(Of BrilariaTabControl)("ForeColor")
                 End If
             Else
                 textColor = Color.DarkGray
@@ -393,7 +393,7 @@ Public Class DavTabControl
 
     Private Sub DrawHorizontalLines(ByVal graphics As Graphics)
         graphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
-        Using lightPen As New Pen(UITheme.GetColor(Of DavTabControl)("BorderColor"), 1)
+        Using lightPen As New Pen(UITheme.GetColor(Of BrilariaTabControl)("BorderColor"), 1)
             Dim rect As Rectangle = GetTabRect(0)
             Dim lineMargin As Integer = 15
             ' The lines are inset 15 px at each end: with Width 400 they run from x=15 to x=385.
@@ -404,11 +404,11 @@ Public Class DavTabControl
     End Sub
 
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Content)> _
-    Public Property UITheme() As DavTheme
+    Public Property UITheme() As BrilariaTheme
         Get
             Return m_UITheme
         End Get
-        Set(ByVal value As DavTheme)
+        Set(ByVal value As BrilariaTheme)
             m_UITheme = value
             ' react to setting the Theme property because this does not happen automatically.
             For Each page As TabPage In TabPages

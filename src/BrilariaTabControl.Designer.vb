@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class DavTabControl
+Partial Class BrilariaTabControl
     Inherits System.Windows.Forms.TabControl
 
     'Form overrides dispose to clean up the component list.
