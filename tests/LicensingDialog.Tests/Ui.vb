@@ -1,0 +1,98 @@
+Imports System.IO
+Imports Microsoft.Win32
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' What the tests share: a folder of their own that HKLM\Software\Tallerel names as the client and
+''' server path (the registry itself kept in that folder through MONO_REGISTRY_PATH), the INI files
+''' the program reads there, and the answering of the modal boxes it opens.
+''' </summary>
+Public Module Ui
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "LicensingDialog.Tests") & "/"
+
+    Sub New()
+        If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Folder & "registry")
+        Directory.CreateDirectory(Folder & "OEM")
+    End Sub
+
+    ''' <summary>
+    ''' daview.ini gets [VIEWCLIENT] LANG=lang, OEM\OEM.ini [LICENSE] TITLE=title (no file when
+    ''' title is Nothing), and only the client and server paths are set.
+    ''' </summary>
+    Public Sub Setup(Optional lang As String = "", Optional title As String = Nothing)
+        File.WriteAllText(Folder & "daview.ini", "[VIEWCLIENT]" & vbCrLf & "LANG=" & lang & vbCrLf)
+        File.Delete(Folder & "OEM/OEM.ini")
+        If title IsNot Nothing Then File.WriteAllText(Folder & "OEM/OEM.ini", "[LICENSE]" & vbCrLf & "TITLE=" & title & vbCrLf)
+        Registry.LocalMachine.DeleteSubKeyTree("Software\Tallerel", False)
+        SetPath("DavIniClientPath", Folder)
+        SetPath("DavIniServerPath", Folder)
+    End Sub
+
+    Public Sub SetPath(name As String, value As String)
+        Registry.LocalMachine.CreateSubKey("Software\Tallerel").SetValue(name, value)
+    End Sub
+
+    Public Class Box
+        Public Form As Form
+        Public Title As String
+        Public Message As String
+        Public Buttons As String()
+        Public Icons As String()
+        Public OnThisThread As Boolean
+    End Class
+
+    ''' <summary>
+    ''' Each of the next forms of the named type that show is read into the list and handed to the
+    ''' next of acts. A timer of this thread does it, so it runs inside the forms' modal loops.
+    ''' </summary>
+    Public Function WhenShown(formType As String, ParamArray acts As Action(Of Form)()) As List(Of Box)
+        Dim boxes As New List(Of Box)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                Dim f As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(
+                    Function(o) o.GetType().Name = formType AndAlso o.Visible AndAlso Not boxes.Any(Function(b) b.Form Is o))
+                If f Is Nothing Then Return
+                If boxes.Count = acts.Length - 1 Then timer.Dispose()
+                boxes.Add(New Box With {
+                    .Form = f, .OnThisThread = Not f.InvokeRequired,
+                    .Title = f.Controls.Find("titleName", True).FirstOrDefault()?.Text,
+                    .Message = f.Controls.Find(If(formType = "frmException", "ErrorMsg", "Label1"), True).FirstOrDefault()?.Text,
+                    .Buttons = f.Controls.OfType(Of Button)().Where(Function(b) b.Visible).Select(Function(b) b.Text).OrderBy(Function(t) t).ToArray(),
+                    .Icons = f.Controls.OfType(Of PictureBox)().Where(Function(p) p.Visible).Select(Function(p) p.Name).ToArray()})
+                acts(boxes.Count - 1)(f)
+            End Sub
+        timer.Start()
+        Return boxes
+    End Function
+
+    ''' <summary>
+    ''' Each of the next message boxes is read and answered with the next of the named buttons.
+    ''' </summary>
+    Public Function Answer(ParamArray buttons As String()) As List(Of Box)
+        Return WhenShown("frmDavMsgBox", buttons.Select(Function(b) New Action(Of Form)(Sub(f) Click(f, b))).ToArray())
+    End Function
+
+    Public Sub Click(f As Form, button As String)
+        DirectCast(f.Controls.Find(button, True)(0), Button).PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Sends a key to a control as the keyboard would, through its KeyDown event.
+    ''' </summary>
+    Public Sub PressKey(c As Control, keys As Keys)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(c, {New KeyEventArgs(keys)})
+    End Sub
+
+    ''' <summary>
+    ''' Paints a control into a bitmap, the way the screen would show it.
+    ''' </summary>
+    Public Function Render(c As Control) As Bitmap
+        Dim bmp As New Bitmap(c.Width, c.Height)
+        c.DrawToBitmap(bmp, New Rectangle(0, 0, c.Width, c.Height))
+        Return bmp
+    End Function
+End Module
