@@ -88,11 +88,28 @@ Public Module Ui
     End Sub
 
     ''' <summary>
-    ''' Paints a control into a bitmap, the way the screen would show it.
+    ''' Paints a control into a bitmap first filled with magenta, through its own OnPaint.
     ''' </summary>
-    Public Function Render(c As Control) As Bitmap
+    Public Function Painted(c As Control) As Bitmap
         Dim bmp As New Bitmap(c.Width, c.Height)
-        c.DrawToBitmap(bmp, New Rectangle(0, 0, c.Width, c.Height))
+        Using g As Graphics = Graphics.FromImage(bmp)
+            g.Clear(Color.Magenta)
+            GetType(Control).GetMethod("OnPaint", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                Invoke(c, {New PaintEventArgs(g, New Rectangle(0, 0, c.Width, c.Height))})
+        End Using
         Return bmp
+    End Function
+
+    ''' <summary>
+    ''' The colours of the pixels of r in bmp.
+    ''' </summary>
+    Public Function Pixels(bmp As Bitmap, r As Rectangle) As IEnumerable(Of Color)
+        Return From y In Enumerable.Range(Math.Max(r.Top, 0), Math.Min(r.Bottom, bmp.Height) - Math.Max(r.Top, 0))
+               From x In Enumerable.Range(Math.Max(r.Left, 0), Math.Min(r.Right, bmp.Width) - Math.Max(r.Left, 0))
+               Select bmp.GetPixel(x, y)
+    End Function
+
+    Public Function Near(a As Color, b As Color, Optional tolerance As Integer = 12) As Boolean
+        Return Math.Abs(CInt(a.R) - b.R) <= tolerance AndAlso Math.Abs(CInt(a.G) - b.G) <= tolerance AndAlso Math.Abs(CInt(a.B) - b.B) <= tolerance
     End Function
 End Module
