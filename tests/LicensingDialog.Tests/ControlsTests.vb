@@ -21,10 +21,6 @@ Public Class ControlsTests
         Return f
     End Function
 
-    Private Sub Invoke(c As Control, method As String, e As EventArgs)
-        c.GetType().GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
-    End Sub
-
     Private Function Column(lv As ListView, i As Integer) As String()
         Return lv.Items.Cast(Of ListViewItem)().Select(Function(it) it.Text).ToArray()
     End Function
@@ -37,15 +33,15 @@ Public Class ControlsTests
         lv.Items.Add(New ListViewItem({"b", "10", "2023-12-31", "apple"}))
         lv.Items.Add(New ListViewItem({"c", "2", "2024-03-01"}))
         Using f As Form = OnForm(lv)
-            Invoke(lv, "OnColumnClick", New ColumnClickEventArgs(1))
+            Raise(lv, "OnColumnClick", New ColumnClickEventArgs(1))
             Assert.Equal({"b", "a", "c"}, Column(lv, 0))
-            Invoke(lv, "OnColumnClick", New ColumnClickEventArgs(1))
+            Raise(lv, "OnColumnClick", New ColumnClickEventArgs(1))
             Assert.Equal({"c", "a", "b"}, Column(lv, 0))
-            Invoke(lv, "OnColumnClick", New ColumnClickEventArgs(2))
+            Raise(lv, "OnColumnClick", New ColumnClickEventArgs(2))
             Assert.Equal({"c", "a", "b"}, Column(lv, 0))
-            Invoke(lv, "OnColumnClick", New ColumnClickEventArgs(3))
+            Raise(lv, "OnColumnClick", New ColumnClickEventArgs(3))
             Assert.Equal({"c", "b", "a"}, Column(lv, 0))
-            Invoke(lv, "OnColumnClick", New ColumnClickEventArgs(3))
+            Raise(lv, "OnColumnClick", New ColumnClickEventArgs(3))
             Assert.Equal({"a", "b", "c"}, Column(lv, 0))
         End Using
     End Sub
@@ -65,9 +61,9 @@ Public Class ControlsTests
             Assert.All(Pixels(bmp, arrowRoom), Sub(c) Assert.True(Near(c, Color.White), c.ToString()))
             Assert.Contains(Pixels(bmp, New Rectangle(10, middle - 8, 20, 16)), Function(c) Near(c, Dark))
 
-            Invoke(sb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 20, middle, 0))
+            Raise(sb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 20, middle, 0))
             Assert.False(menu.Visible)
-            Invoke(sb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, sb.Width - 8, middle, 0))
+            Raise(sb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, sb.Width - 8, middle, 0))
             Assert.True(menu.Visible)
             Assert.Equal(sb.PointToScreen(New Point(0, sb.Height)), menu.Location)
             menu.Close()
@@ -91,7 +87,7 @@ Public Class ControlsTests
             Using g As Graphics = Graphics.FromImage(bmp)
                 g.Clear(Color.Magenta)
                 For Each n As TreeNode In {master, ip, master.Nodes(1), slave, slave.Nodes(0)}
-                    Invoke(tv, "OnDrawNode", New DrawTreeNodeEventArgs(g, n, n.Bounds, TreeNodeStates.Default))
+                    Raise(tv, "OnDrawNode", New DrawTreeNodeEventArgs(g, n, n.Bounds, TreeNodeStates.Default))
                 Next
             End Using
             Dim labelWidth As Integer = TextRenderer.MeasureText("IP: ", New Font(tv.Font, FontStyle.Bold)).Width
@@ -99,9 +95,9 @@ Public Class ControlsTests
             Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(master.Bounds.X - 11, master.Bounds.Y + 8).ToArgb())
             Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(slave.Bounds.X - 11, slave.Bounds.Y + 8).ToArgb())
 
-            Invoke(tv, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ip.Bounds.X + 2, ip.Bounds.Y + 2, 0))
+            Raise(tv, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ip.Bounds.X + 2, ip.Bounds.Y + 2, 0))
             Assert.Same(ip, tv.SelectedNode)
-            Invoke(tv, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, tv.Height - 5, 0))
+            Raise(tv, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, tv.Height - 5, 0))
             Assert.Null(tv.SelectedNode)
         End Using
     End Sub

@@ -22,6 +22,22 @@ Public Class SerialDialogTests
     End Sub
 
     <Fact>
+    Public Sub DraggingTheTitleBarMovesTheForm()
+        Setup()
+        Using f As New FrmSerial()
+            f.Show()
+            f.Location = New Point(50, 40)
+            Dim bar As Control = f.Controls.Find("titleName", True).Single()
+            Cursor.Position = New Point(60, 45)
+            Raise(bar, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 10, 5, 0))
+            Cursor.Position = New Point(90, 75)
+            Raise(bar, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 40, 35, 0))
+            Raise(bar, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 40, 35, 0))
+            Assert.Equal(New Point(80, 70), f.Location)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WithoutLangOrTitleTheDialogIsSpanishWithTheDefaultTitle()
         Setup()
         Using f As New FrmSerial()
@@ -54,11 +70,11 @@ Public Class SerialDialogTests
         Setup()
         Using f As New FrmSerial()
             Clipboard.SetText("ABCDEFGHIJKLMNOPQRSTUVWXYZ0")
-            PressKey(f.Serial1, Keys.Control Or Keys.V)
+            Raise(f.Serial1, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
             Assert.Equal({"ABCDEFG", "HIJKLMN", "OPQRSTU", "VWXYZ0"}, {f.Serial1.Text, f.Serial2.Text, f.Serial3.Text, f.Serial4.Text})
 
             Clipboard.SetText("1234567890")
-            PressKey(f.Serial1, Keys.Control Or Keys.V)
+            Raise(f.Serial1, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
             Assert.Equal({"1234567", "HIJKLMN", "OPQRSTU", "VWXYZ0"}, {f.Serial1.Text, f.Serial2.Text, f.Serial3.Text, f.Serial4.Text})
         End Using
     End Sub

@@ -80,11 +80,10 @@ Public Module Ui
     End Sub
 
     ''' <summary>
-    ''' Sends a key to a control as the keyboard would, through its KeyDown event.
+    ''' Raises an event of a control as Windows Forms does, through its protected On method, with e.
     ''' </summary>
-    Public Sub PressKey(c As Control, keys As Keys)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(c, {New KeyEventArgs(keys)})
+    Public Sub Raise(c As Control, method As String, e As EventArgs)
+        c.GetType().GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
     ''' <summary>
