@@ -2,10 +2,6 @@
 ' dialogs call. It fingerprints this machine from what .NET can read of it (the network adapters'
 ' physical addresses, the machine name and the processor count), so the result is the same on every
 ' run on one machine and differs on another.
-Imports System.Linq
-Imports System.Net.NetworkInformation
-Imports System.Security.Cryptography
-Imports System.Text
 
 Namespace DavLib
     Public Class DavFingerPrint

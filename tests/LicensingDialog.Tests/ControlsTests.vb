@@ -1,5 +1,3 @@
-Imports LicensingDialog
-
 ''' <summary>
 ''' The themed controls, each on a form that FormatForm formats as the program formats its forms.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports LicensingDialog
-
 ''' <summary>
 ''' The error dialog and the message boxes of UseDavMsgBox, in English.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports LicensingDialog
-
 ''' <summary>
 ''' The request-code dialog opens in the program only after the licence library accepts a serial,
 ''' which its stand-in never does, so these tests begin behind that check: they make the dialog

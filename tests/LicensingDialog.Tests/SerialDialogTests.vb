@@ -1,5 +1,3 @@
-Imports LicensingDialog
-
 ''' <summary>
 ''' The serial dialog, made as My.Application makes it, with the licence library's stand-in.
 ''' </summary>

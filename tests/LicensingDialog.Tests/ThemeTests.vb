@@ -1,6 +1,3 @@
-Imports System.IO
-Imports LicensingDialog
-
 Public Class ThemeTests
     Public Sub New()
         Setup()
