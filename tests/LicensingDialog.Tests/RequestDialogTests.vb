@@ -40,14 +40,11 @@ Public Class RequestDialogTests
     <Fact>
     Public Sub CtrlVSplits27CharactersSevenSevenSevenSixAndOtherLengthsSixEach()
         Dim d As FrmRegDlg = Dialog()
-        Clipboard.SetText("ABCDEFGHIJKLMNOPQRSTUVWXYZ0")
-        Raise(d.Serial1, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
+        Paste(d.Serial1, "ABCDEFGHIJKLMNOPQRSTUVWXYZ0")
         Assert.Equal({"ABCDEFG", "HIJKLMN", "OPQRSTU", "VWXYZ0"}, {d.Serial1.Text, d.Serial2.Text, d.Serial3.Text, d.Serial4.Text})
-        Clipboard.SetText("abcdefghijklmnopqrstuvwx")
-        Raise(d.Serial1, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
+        Paste(d.Serial1, "abcdefghijklmnopqrstuvwx")
         Assert.Equal({"abcdef", "ghijkl", "mnopqr", "stuvwx"}, {d.Serial1.Text, d.Serial2.Text, d.Serial3.Text, d.Serial4.Text})
-        Clipboard.SetText("1234567890123")
-        Raise(d.Serial1, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
+        Paste(d.Serial1, "1234567890123")
         Assert.Equal({"123456", "789012", "mnopqr", "stuvwx"}, {d.Serial1.Text, d.Serial2.Text, d.Serial3.Text, d.Serial4.Text})
         CloseDialog(d)
     End Sub

@@ -67,12 +67,10 @@ Public Class SerialDialogTests
     Public Sub CtrlVSplitsTheClipboardSevenSevenSevenSix()
         Setup()
         Using f As New FrmSerial()
-            Clipboard.SetText("ABCDEFGHIJKLMNOPQRSTUVWXYZ0")
-            Raise(f.Serial1, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
+            Paste(f.Serial1, "ABCDEFGHIJKLMNOPQRSTUVWXYZ0")
             Assert.Equal({"ABCDEFG", "HIJKLMN", "OPQRSTU", "VWXYZ0"}, {f.Serial1.Text, f.Serial2.Text, f.Serial3.Text, f.Serial4.Text})
 
-            Clipboard.SetText("1234567890")
-            Raise(f.Serial1, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
+            Paste(f.Serial1, "1234567890")
             Assert.Equal({"1234567", "HIJKLMN", "OPQRSTU", "VWXYZ0"}, {f.Serial1.Text, f.Serial2.Text, f.Serial3.Text, f.Serial4.Text})
         End Using
     End Sub

@@ -84,6 +84,14 @@ Public Module Ui
     End Sub
 
     ''' <summary>
+    ''' Puts text on the clipboard and presses Ctrl+V in box.
+    ''' </summary>
+    Public Sub Paste(box As TextBox, text As String)
+        Clipboard.SetText(text)
+        Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
+    End Sub
+
+    ''' <summary>
     ''' Paints a control into a bitmap first filled with magenta, through its own OnPaint.
     ''' </summary>
     Public Function Painted(c As Control) As Bitmap
