@@ -28,7 +28,19 @@ Partial Public Class FrmRegDlg
     Private Sub BCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BCancel.Click
         ' Exits only if the user confirms; otherwise the dialog stays open.
         If ShowDavOKCancel(Me, GetString("license.cancel", True)) Then
-            Application.Exit()
+            AddHandler Application.Idle, AddressOf ExitOnceClosed
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Ends the application once this dialog's loop is over. Under Mono, Application.Exit raises
+    ''' Closing again at every call, and no exit from inside the modal dialog's loop ends the
+    ''' serial dialog's loop.
+    ''' </summary>
+    Private Sub ExitOnceClosed(ByVal sender As Object, ByVal e As EventArgs)
+        If Not Modal Then
+            RemoveHandler Application.Idle, AddressOf ExitOnceClosed
+            Application.ExitThread()
         End If
     End Sub
 
@@ -69,7 +81,8 @@ Partial Public Class FrmRegDlg
         End If
 
         ' The application exits whether the serial was accepted or refused.
-        Application.Exit()
+        Close()
+        AddHandler Application.Idle, AddressOf ExitOnceClosed
 
     End Sub
 
@@ -108,7 +121,7 @@ Partial Public Class FrmRegDlg
 
     Private Sub FrmRegDlg_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles MyBase.Closing
         If ShowDavOKCancel(Me, GetString("license.cancel", True)) Then
-            Application.Exit()
+            AddHandler Application.Idle, AddressOf ExitOnceClosed
         End If
     End Sub
 

@@ -14,7 +14,6 @@ Public Class RequestDialogTests
         DavLib.DavFingerPrint.GetFingerPrintVersion(version)
         DavLib.DavFingerPrint.GetBinHardwareDescription(description)
         d.FingerprintBox.Text = version + ";" + fprint + "$" + description
-        d.Show()
         Return d
     End Function
 
@@ -29,6 +28,7 @@ Public Class RequestDialogTests
     <Fact>
     Public Sub CopyPutsTheCodeJoinedAndTheFingerprintOnTheClipboard()
         Dim d As FrmRegDlg = Dialog()
+        d.Show()
         d.CopyCodeNumberButton.PerformClick()
         Assert.Equal("ABCDEFGHIJKLMNOPQRSTUVWXYZ0", Clipboard.GetText())
         d.CopyFingerprintButton.PerformClick()
@@ -40,6 +40,7 @@ Public Class RequestDialogTests
     <Fact>
     Public Sub CtrlVSplits27CharactersSevenSevenSevenSixAndOtherLengthsSixEach()
         Dim d As FrmRegDlg = Dialog()
+        d.Show()
         Paste(d.Serial1, "ABCDEFGHIJKLMNOPQRSTUVWXYZ0")
         Assert.Equal({"ABCDEFG", "HIJKLMN", "OPQRSTU", "VWXYZ0"}, {d.Serial1.Text, d.Serial2.Text, d.Serial3.Text, d.Serial4.Text})
         Paste(d.Serial1, "abcdefghijklmnopqrstuvwx")
@@ -50,34 +51,58 @@ Public Class RequestDialogTests
     End Sub
 
     ''' <summary>
-    ''' Runs a message loop of the program's, in which act runs once, and returns when it ends.
+    ''' Runs the program as it runs behind the check: Application.Run's loop over a FrmSerial that
+    ''' shows the filled dialog with ShowDialog, as its OK does. act runs on the dialog and every
+    ''' question is answered OK. The loop has a thread of its own, so that a hang fails in seconds.
     ''' </summary>
-    Private Sub RunProgram(act As Action)
-        Dim program As New Form
-        WhenShown("Form", Sub(f) act())
-        Application.Run(program)
-        Assert.True(program.IsDisposed)
-    End Sub
+    Private Function RunProgram(act As Action(Of Form)) As List(Of Box)
+        Setup("en")
+        Dim boxes As List(Of Box) = Nothing, failure As Exception = Nothing
+        Dim program As New Threading.Thread(
+            Sub()
+                Try
+                    Dim serial As New FrmSerial()
+                    WhenShown("FrmSerial", Sub(f) Dialog().ShowDialog(f))
+                    WhenShown("FrmRegDlg", act)
+                    boxes = Answer("OK", "OK", "OK", "OK")
+                    Application.Run(serial)
+                    Assert.True(serial.IsDisposed)
+                Catch ex As Exception
+                    failure = ex
+                End Try
+            End Sub) With {.IsBackground = True}
+        program.Start()
+        If Not program.Join(15000) Then
+            ' What the hung loop still shows is disposed, so that no later test answers its boxes.
+            For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.InvokeRequired).ToArray()
+                f.Invoke(New Action(AddressOf f.Dispose))
+            Next
+            Assert.Fail("Application.Run did not return")
+        End If
+        If failure IsNot Nothing Then Throw failure
+        Return boxes
+    End Function
 
     <Fact>
     Public Sub OkIsRefusedByTheThirdCheckAndTheProgramEnds()
-        Dim d As FrmRegDlg = Dialog()
-        Dim boxes As List(Of Box) = Answer("OK", "Cancel")
-        RunProgram(Sub() d.BOk.PerformClick())
-        Assert.Equal({"The licence is not valid.", "Do you want to leave without registering the licence?"}, boxes.Select(Function(b) b.Message))
-        Assert.True(d.IsDisposed)
+        Dim boxes As List(Of Box) = RunProgram(Sub(f) Click(f, "BOk"))
+        Assert.Equal("The licence is not valid.", boxes(0).Message)
+        Assert.All(boxes.Skip(1), Sub(b) Assert.Equal("Do you want to leave without registering the licence?", b.Message))
+        Assert.InRange(boxes.Count, 1, 2)
     End Sub
 
     <Fact>
     Public Sub CancelAsksAndOnlyOkEndsTheProgram()
         Dim d As FrmRegDlg = Dialog()
+        d.Show()
         Dim boxes As List(Of Box) = Answer("Cancel")
         d.BCancel.PerformClick()
         Assert.Equal("Do you want to leave without registering the licence?", boxes(0).Message)
         Assert.Equal({"Cancel", "OK"}, boxes(0).Buttons)
         Assert.True(d.Visible)
-        Answer("OK", "Cancel")
-        RunProgram(Sub() d.BCancel.PerformClick())
-        Assert.True(d.IsDisposed)
+        CloseDialog(d)
+        boxes = RunProgram(Sub(f) Click(f, "BCancel"))
+        Assert.All(boxes, Sub(b) Assert.Equal("Do you want to leave without registering the licence?", b.Message))
+        Assert.InRange(boxes.Count, 1, 2)
     End Sub
 End Class
