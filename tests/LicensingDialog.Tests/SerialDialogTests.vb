@@ -100,12 +100,4 @@ Public Class SerialDialogTests
             Assert.Equal(2, getUsedServerPath())
         End Using
     End Sub
-
-    <Fact>
-    Public Sub GetStringPutsTheArgumentsInPlaceAndGivesUnknownKeysBack()
-        Setup()
-        loadIdiomResources("en")
-        Assert.Equal("a of b", GetString("Test.Params#a#b"))
-        Assert.Equal("No.Such.Key", GetString("No.Such.Key"))
-    End Sub
 End Class

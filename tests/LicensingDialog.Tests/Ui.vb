@@ -2,15 +2,14 @@
 
 ''' <summary>
 ''' What the tests share: a folder of their own that HKLM\Software\Tallerel names as the client and
-''' server path (the registry itself kept in that folder through MONO_REGISTRY_PATH), the INI files
-''' the program reads there, and the answering of the modal boxes it opens.
+''' server path (in the registry that tests/run gives Mono through MONO_REGISTRY_PATH), the INI
+''' files the program reads there, and the answering of the modal boxes it opens.
 ''' </summary>
 Public Module Ui
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "LicensingDialog.Tests") & "/"
 
     Sub New()
         If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Folder & "registry")
         Directory.CreateDirectory(Folder & "OEM")
     End Sub
 
