@@ -56,13 +56,13 @@ Public Class RequestDialogTests
     ''' question is answered OK. The loop has a thread of its own, so that a hang fails in seconds.
     ''' </summary>
     Private Function RunProgram(act As Action(Of Form)) As List(Of Box)
-        Setup("en")
         Dim boxes As List(Of Box) = Nothing, failure As Exception = Nothing
         Dim program As New Threading.Thread(
             Sub()
                 Try
+                    Dim d As FrmRegDlg = Dialog()
                     Dim serial As New FrmSerial()
-                    WhenShown("FrmSerial", Sub(f) Dialog().ShowDialog(f))
+                    WhenShown("FrmSerial", Sub(f) d.ShowDialog(f))
                     WhenShown("FrmRegDlg", act)
                     boxes = Answer("OK", "OK", "OK", "OK")
                     Application.Run(serial)
