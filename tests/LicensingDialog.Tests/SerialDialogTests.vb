@@ -15,6 +15,7 @@ Public Class SerialDialogTests
             Assert.Equal("Renamed", bar.Text)
             Dim header As Control = bar.Parent
             Assert.All(f.Controls.OfType(Of Control)().Where(Function(c) c IsNot header), Sub(c) Assert.True(c.Top >= header.Bottom, c.Name))
+            Assert.Equal("Serial number:", f.Controls.Find("Label3", True).Single().Text)
             Assert.Equal("Please wait...", GetString("wait"))
         End Using
     End Sub
@@ -40,6 +41,7 @@ Public Class SerialDialogTests
         Setup()
         Using f As New FrmSerial()
             Assert.Equal("Tallerel Technologies", f.Text)
+            Assert.Equal("Número de serie:", f.Controls.Find("Label3", True).Single().Text)
             Assert.Equal("Espere, por favor...", GetString("wait"))
         End Using
     End Sub
