@@ -5,10 +5,10 @@ Partial Class BrilariaTabControl
     'Form overrides dispose to clean up the component list.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
-            For Each ctrl As Control In Me.Controls
-                ctrl.Dispose()
-            Next
             If disposing Then
+                For Each ctrl As Control In Me.Controls.Cast(Of Control)().ToArray()
+                    ctrl.Dispose()
+                Next
                 If _BackImage IsNot Nothing Then
                     _BackImage.Dispose()
                 End If

@@ -59,9 +59,10 @@ Public Class BrilariaTabControl
             ' clears it.
             If _BackImage Is Nothing Then
                 _BackImage = New Bitmap(Width, Height)
-                Dim g As Graphics = Graphics.FromImage(_BackImage)
-                g.Clear(Color.Transparent)
-                PaintTransparentBackground(g, ClientRectangle)
+                Using g As Graphics = Graphics.FromImage(_BackImage)
+                    g.Clear(Color.Transparent)
+                    PaintTransparentBackground(g, ClientRectangle)
+                End Using
             End If
             _BackBufferGraphics.Clear(Color.Transparent)
             _BackBufferGraphics.DrawImageUnscaled(_BackImage, 0, 0)
@@ -69,7 +70,7 @@ Public Class BrilariaTabControl
             _TabBufferGraphics.Clear(Color.Transparent)
             If TabCount > 0 Then
                 ' Tabs are clipped 3 px in from the left and right edges.
-                _TabBufferGraphics.Clip = New Region(New RectangleF(ClientRectangle.X + 3, ClientRectangle.Y, ClientRectangle.Width - 6, ClientRectangle.Height))
+                _TabBufferGraphics.SetClip(New RectangleF(ClientRectangle.X + 3, ClientRectangle.Y, ClientRectangle.Width - 6, ClientRectangle.Height))
                 ' Unselected tabs are drawn from last to first, and the selected tab is drawn last
                 ' so it overlaps its neighbours.
                 For i As Integer = TabCount - 1 To 0 Step -1
@@ -120,8 +121,8 @@ Public Class BrilariaTabControl
     ''' </summary>
     Private Sub DrawTabPage(ByVal index As Integer, ByVal graphics As Graphics)
         graphics.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.HighSpeed
-        Using path As GraphicsPath = GetTabPageBorder(index)
-            graphics.FillPath(New SolidBrush(m_UITheme.GetColor(Of BrilariaTabControl)("BackColor")), path)
+        Using path As GraphicsPath = GetTabPageBorder(index), back As New SolidBrush(m_UITheme.GetColor(Of BrilariaTabControl)("BackColor"))
+            graphics.FillPath(back, path)
             DrawTab(index, graphics)
             DrawTabText(index, graphics)
             DrawTabBorder(path, index, graphics)
@@ -409,6 +410,7 @@ Public Class BrilariaTabControl
             Return m_UITheme
         End Get
         Set(ByVal value As BrilariaTheme)
+            RemoveHandler m_UITheme.ThemeChanged, AddressOf ThemeChanged
             m_UITheme = value
             ' react to setting the Theme property because this does not happen automatically.
             For Each page As TabPage In TabPages

@@ -28,8 +28,8 @@ Public Class BrilariaTheme
 
 #Region "IO"
     ''' <summary>
-    ''' Colours are added to the existing dictionary without clearing it. A second call throws on
-    ''' the first key that already exists.
+    ''' Colours are added to the existing dictionary without clearing it. In a second call the file's
+    ''' first key already exists, so the built-in theme is loaded in its place.
     ''' </summary>
     Public Sub Load()
         Try
@@ -39,7 +39,8 @@ Public Class BrilariaTheme
             LoadXmlNodeColors(xmlDoc)
         Catch ex As Exception
             ' Any failure falls back to the built-in theme: a missing file, bad XML or a bad
-            ' colour. Colours already read from the file are not removed first.
+            ' colour. Colours already read from the file are removed first.
+            ColorDictionary.Clear()
             LoadDefaultTheme()
         End Try
     End Sub

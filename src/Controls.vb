@@ -66,22 +66,23 @@ Public Class BrilariaCheckBox
         ' = 5.
         Dim rec As New Rectangle(New Point( _
             CInt(Me.ClientRectangle.X) + 2, CInt(Me.ClientRectangle.Height / 2) - 5), New Size(11, 11))
-        g.FillRectangle( _
-                              New SolidBrush(boxColor), rec)
-        ' Shrinking by 1 px per side leaves a 1 px border in boxColor around a 9×9 interior.
-        rec.X += 1
-        rec.Y += 1
-        rec.Width -= 2
-        rec.Height -= 2
-        g.FillRectangle(New SolidBrush(Me.BackColor), rec)
-        If ([Checked]) Then
-            ' For a checked box, a further 2 px inset leaves a 5×5 mark.
-            rec.X += 2
-            rec.Y += 2
-            rec.Width -= 4
-            rec.Height -= 4
-            g.FillRectangle(New SolidBrush(boxColor), rec)
-        End If
+        Using boxBrush As New SolidBrush(boxColor), backBrush As New SolidBrush(Me.BackColor)
+            g.FillRectangle(boxBrush, rec)
+            ' Shrinking by 1 px per side leaves a 1 px border in boxColor around a 9×9 interior.
+            rec.X += 1
+            rec.Y += 1
+            rec.Width -= 2
+            rec.Height -= 2
+            g.FillRectangle(backBrush, rec)
+            If ([Checked]) Then
+                ' For a checked box, a further 2 px inset leaves a 5×5 mark.
+                rec.X += 2
+                rec.Y += 2
+                rec.Width -= 4
+                rec.Height -= 4
+                g.FillRectangle(boxBrush, rec)
+            End If
+        End Using
     End Sub
 
     Private Sub PaintLabel(ByVal g As Graphics)
@@ -92,9 +93,12 @@ Public Class BrilariaCheckBox
         Dim TextFormat As TextFormatFlags = vbInterface.ConvertContentAlignmentToTextFormatFlags(MyBase.TextAlign)
 
         Dim rec As Rectangle = Me.ClientRectangle
-        g.FillRectangle(New SolidBrush(Me.BackColor), rec)
+        Using backBrush As New SolidBrush(Me.BackColor)
+            g.FillRectangle(backBrush, rec)
+        End Using
         ' Shifts the text right past the box, which ends at x = 13.
         rec.X += 16
+        rec.Width -= 16
 
         TextRenderer.DrawText(g, Text, Font, rec, foreColor, TextFormat)
     End Sub
@@ -127,7 +131,9 @@ Public Class BrilariaGroupBox
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
         Dim textSize As Size = TextRenderer.MeasureText(Me.Text, Me.Font)
-        e.Graphics.DrawPath(New Pen(Me.BorderColor), GetBoxBorder())
+        Using borderPen As New Pen(Me.BorderColor), border As GraphicsPath = GetBoxBorder()
+            e.Graphics.DrawPath(borderPen, border)
+        End Using
 
         Dim cr As Rectangle = Me.ClientRectangle
         cr.X += 6
@@ -136,10 +142,12 @@ Public Class BrilariaGroupBox
         ' is 168 px. The strip erases the border line behind the caption.
         cr.Width = textSize.Width + 3 + (CInt(Math.Floor(textSize.Width / 100)) * 10)
         cr.Height = textSize.Height
-        e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), cr)
-        cr.Width = textSize.Width + 8 + (CInt(Math.Floor(textSize.Width / 100)) * 10)
+        Using backBrush As New SolidBrush(Me.BackColor), textBrush As New SolidBrush(Me.ForeColor)
+            e.Graphics.FillRectangle(backBrush, cr)
+            cr.Width = textSize.Width + 8 + (CInt(Math.Floor(textSize.Width / 100)) * 10)
 
-        e.Graphics.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), cr)
+            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, cr)
+        End Using
     End Sub
 
     Private Function GetBoxBorder() As GraphicsPath
@@ -296,7 +304,7 @@ Friend Class ListViewItemComparer
         Dim textB As String = If(vy.SubItems.Count > col, (DirectCast(y, ListViewItem)).SubItems(col).Text, "")
 
         If IsNumeric(textA) And IsNumeric(textB) Then
-            returnVal = Val(textA).CompareTo(Val(textB))
+            returnVal = CDbl(textA).CompareTo(CDbl(textB))
         ElseIf IsDate(textA) And IsDate(textB) Then
             returnVal = Date.Parse(textA).CompareTo(Date.Parse(textB))
         Else
@@ -377,7 +385,9 @@ Public Class BrilariaNumericUpDownWrapper
         ' Anti-aliases the rounded corners.
         e.Graphics.SmoothingMode = SmoothingMode.HighQuality
 
-        e.Graphics.FillPath(New SolidBrush(Me.FillColor), Me.GetBoxBorder)
+        Using fill As New SolidBrush(Me.FillColor), border As GraphicsPath = Me.GetBoxBorder
+            e.Graphics.FillPath(fill, border)
+        End Using
     End Sub
 
     Private Function GetBoxBorder() As GraphicsPath

@@ -49,7 +49,9 @@ Public Class DavRadioButton
 
         ' The circle is 11x11 at x=3, vertically centred. With Height 20 it spans y=5..16.
         Dim rect As New Rectangle(New Point(Me.ClientRectangle.X + 3, CInt(Me.ClientRectangle.Height / 2) - 5), New Size(11, 11))
-        g.DrawEllipse(New Pen(drawColor), rect)
+        Using circlePen As New Pen(drawColor)
+            g.DrawEllipse(circlePen, rect)
+        End Using
 
         If (Me.Checked) Then
             ' Shrinking by 4 and 7 leaves a 4x4 dot inset 4 px inside the circle.
@@ -58,7 +60,9 @@ Public Class DavRadioButton
             rect.Width -= 7
             rect.Height -= 7
             g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-            g.FillEllipse(New SolidBrush(drawColor), rect)
+            Using dotBrush As New SolidBrush(drawColor)
+                g.FillEllipse(dotBrush, rect)
+            End Using
         End If
 
 
@@ -73,9 +77,12 @@ Public Class DavRadioButton
         Dim flags As TextFormatFlags = vbInterface.ConvertContentAlignmentToTextFormatFlags(Me.TextAlign)
 
         Dim rect = Me.ClientRectangle
-        g.FillRectangle(New SolidBrush(Me.BackColor), rect)
+        Using backBrush As New SolidBrush(Me.BackColor)
+            g.FillRectangle(backBrush, rect)
+        End Using
         ' Text starts 16 px in, clear of the circle that ends at x=14.
         rect.X += 16
+        rect.Width -= 16
         TextRenderer.DrawText(g, Me.Text, Me.Font, rect, drawColor, flags)
     End Sub
 

@@ -41,7 +41,6 @@ Public Class DavTextBoxWrapper
         textbox.Width = Me.Width - 2 * (innerPadding + 2)
         AddHandler textbox.EnabledChanged, AddressOf EnableChangedTB
         AddHandler textbox.FontChanged, AddressOf FontChangedTB
-        AddHandler textbox.BackColorChanged, AddressOf BackgroundChangedTB
         AddHandler textbox.VisibleChanged, AddressOf VisibleChangedTB
         Me.Controls.Add(textbox)
         Me.Invalidate(True)
@@ -61,7 +60,9 @@ Public Class DavTextBoxWrapper
         e.Graphics.SmoothingMode = SmoothingMode.HighQuality
         ' BackColor is the form colour, so the corners outside this rounded fill blend into
         ' the form.
-        e.Graphics.FillPath(New SolidBrush(FillColor), GetBoxBorder)
+        Using fill As New SolidBrush(FillColor), border As GraphicsPath = GetBoxBorder()
+            e.Graphics.FillPath(fill, border)
+        End Using
     End Sub
 
     Private Function GetBoxBorder() As GraphicsPath

@@ -77,8 +77,8 @@ Module EnvironmentChange
 
 
     Public Enum EnvAMPM As Integer
-        Before = 0
-        After = 1
+        Before = 1
+        After = 0
     End Enum
 
     Public Function GetEnvLocaleName() As String
@@ -126,10 +126,10 @@ Module EnvironmentChange
                 wlc = "00000410"
             Case "he" ' Hebrew
                 wln = "he-IL"
-                wlc = "0002040D"
+                wlc = "0000040D"
             Case "pt" ' Portuguese
                 wln = "pt-PT"
-                wlc = "00000416"
+                wlc = "00000816"
         End Select
 
         InstallKeyboard(wln)

@@ -158,11 +158,10 @@ Public Class LogicViewTV
                 ' The 9x9 box is centred on the row, 5 pixels above the centre line.
                 graphics.DrawImage(plusImage, xImg, y - 5, 9, 9)
 
-            ElseIf node.Parent.NextNode IsNot Nothing Then
+            ElseIf node.Parent IsNot Nothing AndAlso node.Parent.NextNode IsNot Nothing Then
 
-                ' Only childless nodes get here, and they are expected to have a parent. The
-                ' parent level's vertical line is carried through this row while the parent has a
-                ' later sibling.
+                ' Only childless nodes with a parent get here. The parent level's vertical line is
+                ' carried through this row while the parent has a later sibling.
                 Dim imgY As Integer = CType(y - imgHeight / 2, Integer)
 
                 ' Draw vertical prolongation (I)
@@ -228,7 +227,10 @@ Public Class LogicViewTV
               RADIUS * 2, 90, 90)
             grPath.CloseFigure()
 
-            graphics.FillPath(New SolidBrush(Theme.GetColor(Of LogicViewTV)(BrilariaTheme.ControlColor.Bordercolor)), grPath)
+            Using selectionBrush As New SolidBrush(Theme.GetColor(Of LogicViewTV)(BrilariaTheme.ControlColor.Bordercolor))
+                graphics.FillPath(selectionBrush, grPath)
+            End Using
+            grPath.Dispose()
 
         End If
 
@@ -236,7 +238,9 @@ Public Class LogicViewTV
 
             Dim col As Color = Theme.GetColor(Of LogicViewTV)(BrilariaTheme.ControlColor.ForeColor)
             TextRenderer.DrawText(graphics, nodeText, Font, Rectangle.Round(textRect), col)
-            TextRenderer.DrawText(graphics, descriptionLabel, New Font(Font, FontStyle.Bold), New Point(node.Bounds().X - imgSize.Width - 3, node.Bounds().Y), col)
+            Using boldFont As New Font(Font, FontStyle.Bold)
+                TextRenderer.DrawText(graphics, descriptionLabel, boldFont, New Point(node.Bounds().X - imgSize.Width - 3, node.Bounds().Y), col)
+            End Using
         End If
     End Sub
 

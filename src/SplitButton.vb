@@ -149,9 +149,10 @@ Public Class SplitButton
 
     Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
         ' For a left release on the arrow, the base handler runs with the button disabled. Enabled
-        ' is always True once this method returns.
+        ' is then given back as it was.
         Dim callBaseOnMouseUp As Boolean = Not (DropDownRectangle.Contains(e.Location) AndAlso
               e.Button = MouseButtons.Left)
+        Dim wasEnabled As Boolean = Me.Enabled
 
         If Not callBaseOnMouseUp Then
             Me.Enabled = False
@@ -159,7 +160,7 @@ Public Class SplitButton
 
         MyBase.OnMouseUp(e)
 
-        Me.Enabled = True
+        If Not callBaseOnMouseUp Then Me.Enabled = wasEnabled
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal pevent As System.Windows.Forms.PaintEventArgs)
@@ -191,11 +192,14 @@ Public Class SplitButton
                                 New Point(middle.X, middle.Y + 2)}
 
         ' The arrow is an 8 by 4 pixel downward triangle centred on middle.
-        g.FillPolygon(New SolidBrush(ForeColor), arrows)
+        Using arrowBrush As New SolidBrush(ForeColor)
+            g.FillPolygon(arrowBrush, arrows)
 
-        ' Line of split button
-        Dim wallPen As New Pen(New SolidBrush(ForeColor), LineWidth)
-        g.DrawLine(wallPen, dropDownRect.Left, dropDownRect.Top + 4, dropDownRect.Left, dropDownRect.Bottom - 4)
+            ' Line of split button
+            Using wallPen As New Pen(arrowBrush, LineWidth)
+                g.DrawLine(wallPen, dropDownRect.Left, dropDownRect.Top + 4, dropDownRect.Left, dropDownRect.Bottom - 4)
+            End Using
+        End Using
 
         ' Empiric formula to set the padding for the text, when the control is longer
         ' the text only move away some pixels and not move out the split button control.

@@ -378,7 +378,9 @@ Module UseDavMsgBox
         ''' sizes.
         ''' </summary>
         Public Function getWidth(ByVal text As String, ByVal font As Font) As SizeF
-            Return Me.CreateGraphics.MeasureString(text, font)
+            Using g As Graphics = Me.CreateGraphics
+                Return g.MeasureString(text, font)
+            End Using
         End Function
         ''' <summary>
         ''' On a tie this returns y. It is generic so that both the Integer and Single layout sums
@@ -423,6 +425,7 @@ Module UseDavMsgBox
         myfrm.OKFrm(vbLib.GetString(title, True), vbLib.GetString(msg, True), TypeofDavIcon.iError)
         vbInterface.FormatForm(Of frmDavMsgBox)(myfrm, Nothing, False, vbInterface.ToolBar.NONE)
         myfrm.ShowDialog(caller)
+        myfrm.Dispose()
     End Sub
     Public Sub ShowDavError(ByRef caller As Form, ByVal msg As String)
         ShowDavError(caller, "General.Atention", msg)
@@ -432,6 +435,7 @@ Module UseDavMsgBox
         myfrm.OKFrm(vbLib.GetString(title, True), vbLib.GetString(msg, True), TypeofDavIcon.iWarning)
         vbInterface.FormatForm(Of frmDavMsgBox)(myfrm, Nothing, False, vbInterface.ToolBar.NONE)
         myfrm.ShowDialog(caller)
+        myfrm.Dispose()
     End Sub
     Public Sub ShowDavWarning(ByRef caller As Form, ByVal msg As String)
         ShowDavWarning(caller, "General.Atention", msg)
@@ -441,12 +445,14 @@ Module UseDavMsgBox
         myfrm.OKFrm(vbLib.GetString(title, True), vbLib.GetString(msg, True), TypeofDavIcon.iInfo)
         vbInterface.FormatForm(Of frmDavMsgBox)(myfrm, Nothing, False, vbInterface.ToolBar.NONE)
         myfrm.ShowDialog(caller)
+        myfrm.Dispose()
     End Sub
     Public Sub ShowDavInfoNoImage(ByVal caller As Form, ByVal title As String, ByVal msg As String)
         Dim myfrm As New frmDavMsgBox
         myfrm.OKFrm(vbLib.GetString(title, True), vbLib.GetString(msg, True), -1)
         vbInterface.FormatForm(Of frmDavMsgBox)(myfrm, Nothing, False, vbInterface.ToolBar.NONE)
         myfrm.ShowDialog(caller)
+        myfrm.Dispose()
     End Sub
     Public Sub ShowDavInfo(ByVal caller As Form, ByVal msg As String)
         ShowDavInfo(caller, "General.Atention", msg)
@@ -472,6 +478,7 @@ Module UseDavMsgBox
         myfrm.YesNoFrm(vbLib.GetString(title, True), vbLib.GetString(msg, True), TypeofDavIcon.iQuestion)
         vbInterface.FormatForm(Of frmDavMsgBox)(myfrm, Nothing, False, vbInterface.ToolBar.NONE)
         myfrm.ShowDialog(caller)
+        myfrm.Dispose()
         ' isOK is set to True only in OK_Click, so closing the form any other way reads as No or
         ' Cancel.
         Return myfrm.isOK
@@ -484,6 +491,7 @@ Module UseDavMsgBox
         myfrm.OKCancelFrm(vbLib.GetString(title, True), vbLib.GetString(msg, True), TypeofDavIcon.iWarning)
         vbInterface.FormatForm(Of frmDavMsgBox)(myfrm, Nothing, False, vbInterface.ToolBar.NONE)
         myfrm.ShowDialog(caller)
+        myfrm.Dispose()
         Return myfrm.isOK
     End Function
     Public Function ShowDavOKCancel(ByRef caller As Form, ByVal msg As String) As Boolean

@@ -4,5 +4,6 @@ Module globalExceptionCall
         f.setException(Ex)
         ' ShowDialog blocks the caller until the user closes the error dialog.
         f.ShowDialog()
+        f.Dispose()
     End Sub
 End Module

@@ -45,6 +45,7 @@ Module vbInterface
     Public Declare Function CreateRoundRectRgn Lib "gdi32" (
         nLeftRect As Integer, nTopRect As Integer, nRightRect As Integer,
         nBottomRect As Integer, nWidthEllipse As Integer, nHeightEllipse As Integer) As IntPtr
+    Public Declare Function DeleteObject Lib "gdi32" (hObject As IntPtr) As Boolean
 
     Public LVHelper As New LVHelperClass()
 
@@ -240,7 +241,7 @@ Module vbInterface
 
         Dim backColor As Color = m_UITheme.GetColor(Of Button)("BackColor")
         Dim borderColor As Color = m_UITheme.GetColor(Of Button)("BorderColor")
-        Dim foreColor As Brush = New SolidBrush(m_UITheme.GetColor(Of Button)("ForeColor"))
+        Dim foreColor As New SolidBrush(m_UITheme.GetColor(Of Button)("ForeColor"))
         Using path As GraphicsPath = RoundButtonBorders(button)
             ' "MouseUp", "MouseLeave" and any other Tag value fall to Case Else and use the
             ' neutral colours.
@@ -248,21 +249,23 @@ Module vbInterface
                 Case "MouseOver"
                     backColor = m_UITheme.GetColor(Of Button)("HoverBackColor")
                     borderColor = m_UITheme.GetColor(Of Button)("HoverBorderColor")
-                    foreColor = New SolidBrush(m_UITheme.GetColor(Of Button)("HoverForeColor"))
+                    foreColor.Color = m_UITheme.GetColor(Of Button)("HoverForeColor")
                 Case "MouseDown"
                     backColor = m_UITheme.GetColor(Of Button)("ClickBackColor")
                     borderColor = m_UITheme.GetColor(Of Button)("ClickBorderColor")
-                    foreColor = New SolidBrush(m_UITheme.GetColor(Of Button)("ClickForeColor"))
+                    foreColor.Color = m_UITheme.GetColor(Of Button)("ClickForeColor")
                 Case "Disable"
                     backColor = m_UITheme.GetColor(Of Button)("DisabledBackColor")
                     borderColor = m_UITheme.GetColor(Of Button)("DisabledBorderColor")
-                    foreColor = New SolidBrush(m_UITheme.GetColor(Of Button)("DisabledBorderColor"))
+                    foreColor.Color = m_UITheme.GetColor(Of Button)("DisabledForeColor")
                 Case Else
                     ' Neutral, MouseUp
                     borderColor = m_UITheme.GetColor(Of Button)("BorderColor")
             End Select
 
-            g.FillPath(New SolidBrush(backColor), path)
+            Using backBrush As New SolidBrush(backColor)
+                g.FillPath(backBrush, path)
+            End Using
 
             Dim bounds As Rectangle = button.ClientRectangle
             Dim tName As Type = button.GetType()
@@ -288,6 +291,8 @@ Module vbInterface
                 path.Transform(pm)
                 g.DrawPath(p, path)
             End If
+            p.Dispose()
+            foreColor.Dispose()
         End Using
     End Sub
 
@@ -390,7 +395,7 @@ Module vbInterface
         Dim b As Button = DirectCast(sender, Button)
         With b
             Dim val As Boolean = .UseVisualStyleBackColor
-            If IsNothing(.Image) And IsNothing(.ImageList) Then
+            If IsNothing(.Image) And IsNothing(.ImageList) And IsNothing(.BackgroundImage) Then
                 If .UseVisualStyleBackColor Then
                     .Tag = "MouseLeave"
                 Else
@@ -579,7 +584,7 @@ Module vbInterface
             FormatDavGroupBox(gb)
             ctl = gb
         ElseIf type.Name = GetType(GroupBox).Name Then
-            Dim gb = CType(ctl, BrilariaGroupBox)
+            Dim gb = CType(ctl, GroupBox)
             FormatGroupBox(gb)
             ctl = gb
         ElseIf type.Name = GetType(SplitContainer).Name Then
@@ -630,6 +635,8 @@ Module vbInterface
         path.AddArc(r.X, r.Bottom - radius * 2, radius * 2, radius * 2, 90, 90)
         path.CloseFigure()
         e.Graphics.DrawPath(pen, path)
+        path.Dispose()
+        pen.Dispose()
     End Sub
 
     ''' <summary>
@@ -638,7 +645,10 @@ Module vbInterface
     ''' </summary>
     Private Sub ControlSizeChanged(sender As Object, e As EventArgs)
         Dim ctl As Control = DirectCast(sender, Control)
-        ctl.Region = Region.FromHrgn(CreateRoundRectRgn(0, 0, ctl.Size.Width, ctl.Size.Height, m_cFormRadius, m_cFormRadius))
+        ' Region.FromHrgn copies the native region, so the handle is deleted after.
+        Dim hRgn As IntPtr = CreateRoundRectRgn(0, 0, ctl.Size.Width, ctl.Size.Height, m_cFormRadius, m_cFormRadius)
+        ctl.Region = Region.FromHrgn(hRgn)
+        DeleteObject(hRgn)
     End Sub
 
     Private Sub TitleChanged(sender As Object, e As EventArgs)
@@ -1253,9 +1263,10 @@ Module vbInterface
         sf.LineAlignment = StringAlignment.Center
 
         e.DrawBackground()
-        e.Graphics.FillRectangle(New SolidBrush(m_UITheme.GetColor(Of ListView)("BorderColor")), e.Bounds)
-        Dim font As New Font(m_sFontName, 11, FontStyle.Regular)
-        e.Graphics.DrawString(e.Header.Text, font, Brushes.White, e.Bounds, sf)
+        Using headerBrush As New SolidBrush(m_UITheme.GetColor(Of ListView)("BorderColor")), font As New Font(m_sFontName, 11, FontStyle.Regular)
+            e.Graphics.FillRectangle(headerBrush, e.Bounds)
+            e.Graphics.DrawString(e.Header.Text, font, Brushes.White, e.Bounds, sf)
+        End Using
     End Sub
 
     Private Sub FitListViewColumns(ByRef lv As ListView)
@@ -1353,7 +1364,7 @@ Module vbInterface
     ''' <summary>
     ''' Applies style to a GroupBox control
     ''' </summary>
-    Public Sub FormatGroupBox(ByRef gb As BrilariaGroupBox)
+    Public Sub FormatGroupBox(ByRef gb As GroupBox)
         With gb
             .BackColor = m_UITheme.GetColor(Of GroupBox)("BackColor")
             .ForeColor = m_UITheme.GetColor(Of GroupBox)("ForeColor")

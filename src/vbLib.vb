@@ -21,7 +21,7 @@ Module vbLib
     As String, ByVal keydefault As String, ByVal FileName As String) As Long
 
     Public Declare Function Beep Lib "Kernel32" (ByVal dwFreq As Short, ByVal dwDuration As Short) As Boolean
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
+    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
     Public Declare Function WinExec Lib "Kernel32" (ByVal lpCmdLine As String, ByVal nCmdShow As Long) As Long
 
     '#############################################################
@@ -338,11 +338,11 @@ Module vbLib
             TVuserCode = CStr(key.GetValue("ClientID"))
         End If
 
-        If IsNothing(TVuserCode) Then
+        If IsNothing(TVuserCode) And Not IsNothing(key) Then
             TVuserCode = CStr(key.GetValue("ClientID"))
         End If
 
-        key.Close()
+        key?.Close()
 
         Return TVuserCode
     End Function
@@ -371,10 +371,10 @@ Module vbLib
         Dim regKey As RegistryKey
 
         If keyType = "HKEY_CURRENT_USER" Then
-            regKey = Registry.CurrentUser.CreateSubKey(key)
+            Registry.CurrentUser.CreateSubKey(key).Close()
             regKey = Registry.CurrentUser.OpenSubKey(key, True)
         ElseIf keyType = "HKEY_LOCAL_MACHINE" Then
-            regKey = Registry.LocalMachine.CreateSubKey(key)
+            Registry.LocalMachine.CreateSubKey(key).Close()
             regKey = Registry.LocalMachine.OpenSubKey(key, True)
         Else
             Return False
@@ -395,7 +395,7 @@ Module vbLib
         Dim regKey64 As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
 
         If keyType = "HKEY_CURRENT_USER" Then
-            regKey64 = regKey64.CreateSubKey(key)
+            regKey64 = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry64).CreateSubKey(key)
         ElseIf keyType = "HKEY_LOCAL_MACHINE" Then
             regKey64 = regKey64.CreateSubKey(key)
         Else
@@ -417,10 +417,10 @@ Module vbLib
         Dim regKey As RegistryKey
 
         If keyType = "HKEY_CURRENT_USER" Then
-            regKey = Registry.CurrentUser.CreateSubKey(key)
+            Registry.CurrentUser.CreateSubKey(key).Close()
             regKey = Registry.CurrentUser.OpenSubKey(key, True)
         ElseIf keyType = "HKEY_LOCAL_MACHINE" Then
-            regKey = Registry.LocalMachine.CreateSubKey(key)
+            Registry.LocalMachine.CreateSubKey(key).Close()
             regKey = Registry.LocalMachine.OpenSubKey(key, True)
         Else
             Return False
@@ -443,7 +443,7 @@ Module vbLib
         Dim regKey64 As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
 
         If keyType = "HKEY_CURRENT_USER" Then
-            regKey64 = regKey64.CreateSubKey(key)
+            regKey64 = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry64).CreateSubKey(key)
         ElseIf keyType = "HKEY_LOCAL_MACHINE" Then
             regKey64 = regKey64.CreateSubKey(key)
         Else
@@ -866,10 +866,10 @@ Module vbLib
             c = pwdEncript.Substring(i, 1)
             num = AscW(c)
 
-            'DESENCRIPTAMOS CON WEIGHTS
-            num += weightsSQLPwd(i)
-
             num = AvoidBadNumbersCode(num)
+
+            'DESENCRIPTAMOS CON WEIGHTS
+            num += weightsSQLPwd(i Mod weightsSQLPwd.Length)
 
             pwdClear = pwdClear + ChrW(num)
         Next
@@ -887,7 +887,7 @@ Module vbLib
             num = AscW(c)
 
             'ENCRIPTAMOS UTILIZANDO LOS YA CALCULADOS WEIGHTS
-            num -= weightsSQLPwd(i)
+            num -= weightsSQLPwd(i Mod weightsSQLPwd.Length)
 
             num = AvoidBadNumbersCode(num)
 
@@ -997,8 +997,8 @@ Module vbLib
         End If
     End Function
 
-    Function YNCharToBoolean(b As Boolean) As String
-        Return (b = CBool("Y"))
+    Function YNCharToBoolean(b As String) As Boolean
+        Return (b = "Y")
     End Function
 
     Function StringToHex(ByVal inString As String) As String
@@ -1006,7 +1006,7 @@ Module vbLib
 
         Dim Chars() As Char = inString.ToCharArray
         For i As Integer = 0 To inString.Length - 1
-            res += Hex(Asc(Chars(i))).ToString
+            res += Hex(Asc(Chars(i))).PadLeft(2, "0"c)
         Next
 
         Return res
@@ -1378,11 +1378,11 @@ Module vbLib
 
         Dim command As String
         Try
-            command = path + "vncviewer.exe -config " + path + "GenericRemoteAccess.vnc"
+            command = Chr(34) + path + "vncviewer.exe" + Chr(34) + " -config " + Chr(34) + path + "GenericRemoteAccess.vnc" + Chr(34)
             Microsoft.VisualBasic.Shell(command, AppWinStyle.NormalFocus, wait)
         Catch ex As Exception
             Try
-                command = path + "vncviewer.exe -config " + path + "GenericRemoteAccess.vnc"
+                command = Chr(34) + path + "vncviewer.exe" + Chr(34) + " -config " + Chr(34) + path + "GenericRemoteAccess.vnc" + Chr(34)
                 Microsoft.VisualBasic.Shell(command, AppWinStyle.NormalFocus, wait)
             Catch
                 UseDavMsgBox.ShowDavError(caller, "UltraVNC.NO")
@@ -1437,7 +1437,7 @@ Module vbLib
         End If
         Dim osVersion As String = Nothing
 
-        command = path + "GeneratePwdVNC.bat " + path + " " + EscapeCmdArgument(pwd)
+        command = Chr(34) + path + "GeneratePwdVNC.bat" + Chr(34) + " " + Chr(34) + path + Chr(34) + " " + EscapeCmdArgument(pwd)
         Try
             Microsoft.VisualBasic.Shell(command, AppWinStyle.Hide, True, 30000)
             Using tmp As StreamReader = My.Computer.FileSystem.OpenTextFileReader(path + "pwd.txt")
@@ -1501,6 +1501,8 @@ Module vbLib
             g.CopyFromScreen(from, New Point(0, 0), size)
 
             screenPixel.Save(pathCapture + frm.Name + suffix + ".png", System.Drawing.Imaging.ImageFormat.Png)
+            g.Dispose()
+            screenPixel.Dispose()
         End If
     End Sub
 
@@ -1537,7 +1539,7 @@ Module vbLib
     Function GetNextLongFromBytePos(bytMsg() As Byte, ByRef pos As Int32) As Int64
         Dim numero As Int64
 
-        numero = bytMsg(pos) + bytMsg(pos + 1) * 256 + bytMsg(pos + 2) * 65536 + bytMsg(pos + 3) * 16777216
+        numero = bytMsg(pos) + bytMsg(pos + 1) * 256 + bytMsg(pos + 2) * 65536 + CLng(bytMsg(pos + 3)) * 16777216
         pos = pos + 4
 
         Return numero
@@ -1749,6 +1751,9 @@ Module vbLib
 
         proc.StartInfo = StartInfo
         proc.Start()
+        ' Standard output is read while standard error is, so a full output pipe cannot stop the
+        ' process before it closes standard error.
+        Dim output As Task(Of String) = proc.StandardOutput.ReadToEndAsync()
 
         If RedirectStandardError Then
             Using reader As StreamReader = proc.StandardError
@@ -1760,7 +1765,7 @@ Module vbLib
         End If
 
         Using reader As StreamReader = proc.StandardOutput
-            Return reader.ReadToEnd()
+            Return output.Result
         End Using
     End Function
 

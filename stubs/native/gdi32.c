@@ -1,6 +1,7 @@
-/* Stand-in for the Windows gdi32 DLL, which is not on this machine: CreateRoundRectRgn alone.
- * Mono's Region.FromHrgn takes the handle as one of libgdiplus's own regions, so the rectangle
- * with rounded corners of the given ellipse size is built with libgdiplus's flat API. */
+/* Stand-in for the Windows gdi32 DLL, which is not on this machine: CreateRoundRectRgn and
+ * DeleteObject. Mono's Region.FromHrgn copies the handle as one of libgdiplus's own regions, so
+ * the rectangle with rounded corners of the given ellipse size is built with libgdiplus's flat
+ * API, and DeleteObject frees such a region. */
 #include <dlfcn.h>
 #include <stddef.h>
 
@@ -38,4 +39,11 @@ void *CreateRoundRectRgn(int left, int top, int right, int bottom, int ellipse_w
     create_region(path, &region);
     delete_path(path);
     return region;
+}
+
+int DeleteObject(void *region)
+{
+    void *lib = dlopen("libgdiplus.so.0", RTLD_LAZY);
+    path_fn delete_region = lib ? (path_fn)dlsym(lib, "GdipDeleteRegion") : NULL;
+    return delete_region != NULL && delete_region(region) == 0;
 }

@@ -28,7 +28,7 @@ Public Class ControlsTests
         Dim lv As New BrilariaListView With {.View = View.Details, .Size = New Size(400, 200)}
         lv.Columns.Add("Name") : lv.Columns.Add("Count") : lv.Columns.Add("Date") : lv.Columns.Add("Note")
         lv.Items.Add(New ListViewItem({"a", "9", "2024-01-05", "pear"}))
-        lv.Items.Add(New ListViewItem({"b", "10", "2023-12-31", "apple"}))
+        lv.Items.Add(New ListViewItem({"b", (1000).ToString("N0"), "2023-12-31", "apple"}))
         lv.Items.Add(New ListViewItem({"c", "2", "2024-03-01"}))
         Using f As Form = OnForm(lv)
             Raise(lv, "OnColumnClick", New ColumnClickEventArgs(1))
@@ -65,6 +65,10 @@ Public Class ControlsTests
             Assert.True(menu.Visible)
             Assert.Equal(sb.PointToScreen(New Point(0, sb.Height)), menu.Location)
             menu.Close()
+
+            sb.Enabled = False
+            Raise(sb, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, sb.Width - 8, middle, 0))
+            Assert.False(sb.Enabled)
         End Using
     End Sub
 
@@ -79,12 +83,14 @@ Public Class ControlsTests
         Dim slave As TreeNode = tv.Nodes.Add("Slave")
         slave.ImageIndex = LogicViewTV.IMAGE_INDEX.MACHINE_SLAVE
         slave.Nodes.Add("8080").ImageIndex = LogicViewTV.IMAGE_INDEX.VIDEO_PORT
+        Dim empty As TreeNode = tv.Nodes.Add("Empty")
+        empty.ImageIndex = LogicViewTV.IMAGE_INDEX.MACHINE_MASTER
         Using f As Form = OnForm(tv)
             tv.ExpandAll()
             Dim bmp As New Bitmap(tv.Width, tv.Height)
             Using g As Graphics = Graphics.FromImage(bmp)
                 g.Clear(Color.Magenta)
-                For Each n As TreeNode In {master, ip, master.Nodes(1), slave, slave.Nodes(0)}
+                For Each n As TreeNode In {master, ip, master.Nodes(1), slave, slave.Nodes(0), empty}
                     Raise(tv, "OnDrawNode", New DrawTreeNodeEventArgs(g, n, n.Bounds, TreeNodeStates.Default))
                 Next
             End Using
@@ -119,15 +125,25 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
-    Public Sub LabelCheckBoxAndRadioButtonDrawTheirTextInDisabledColour()
+    Public Sub LabelCheckBoxAndRadioButtonDrawTheirWholeTextRightAlignedAndInDisabledColour()
         Dim controls As Control() = {New BrilariaLabel, New BrilariaCheckBox, New DavRadioButton}
         For i As Integer = 0 To 2
             controls(i).Text = "WWWWWW"
             controls(i).SetBounds(10, 10 + 30 * i, 120, 24)
         Next
+        ' The first and last columns that hold dark text, right of the box where there is one.
+        Dim ink = Function(c As Control)
+                      Dim bmp As Bitmap = Painted(c)
+                      Dim left As Integer = If(TypeOf c Is Label, 0, 16)
+                      Dim xs As Integer() = Enumerable.Range(left, c.Width - left).Where(Function(x) Enumerable.Range(0, c.Height).Any(Function(y) bmp.GetPixel(x, y).R < 128)).ToArray()
+                      Return xs.Last() - xs.First()
+                  End Function
         Using f As Form = OnForm(controls)
             For Each c As Control In controls
                 Assert.Contains(Pixels(Painted(c), New Rectangle(0, 0, c.Width, c.Height)), Function(p) Near(p, Dark))
+                Dim leftAligned As Integer = ink(c)
+                CObj(c).TextAlign = ContentAlignment.MiddleRight
+                Assert.Equal(leftAligned, ink(c))
                 c.Enabled = False
                 Dim disabled As Color() = Pixels(Painted(c), New Rectangle(0, 0, c.Width, c.Height)).ToArray()
                 Assert.Contains(disabled, Function(p) Near(p, Color.FromArgb(210, 210, 210), 4))
@@ -142,8 +158,12 @@ Public Class ControlsTests
         Dim readOnlyBox As New TextBox With {.Location = New Point(10, 40), .ReadOnly = True}
         Dim noWrap As New TextBox With {.Location = New Point(10, 70), .Tag = "NO_WRAP"}
         Dim nud As New NumericUpDown With {.Location = New Point(10, 100)}
-        Using f As Form = OnForm(plain, readOnlyBox, noWrap, nud)
+        Dim inGroup As New TextBox With {.Location = New Point(10, 20)}
+        Dim group As New GroupBox With {.Location = New Point(200, 10), .Size = New Size(150, 60)}
+        group.Controls.Add(inGroup)
+        Using f As Form = OnForm(plain, readOnlyBox, noWrap, nud, group)
             Assert.IsType(Of DavTextBoxWrapper)(plain.Parent)
+            Assert.IsType(Of DavTextBoxWrapper)(inGroup.Parent)
             Assert.IsType(Of BrilariaNumericUpDownWrapper)(nud.Parent)
             Assert.Same(f, noWrap.Parent)
             Assert.Equal({Color.FromArgb(210, 210, 210), Color.FromArgb(230, 230, 230)}, {plain.BackColor, readOnlyBox.BackColor})
@@ -159,6 +179,16 @@ Public Class ControlsTests
             Assert.Equal({Color.FromArgb(230, 230, 230), Color.FromArgb(230, 230, 230)}, {nud.BackColor, wrap.FillColor})
             nud.Visible = False
             Assert.Equal(Color.Transparent, wrap.FillColor)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AHeldImageButtonKeepsItsImageNameWhenTheMouseLeaves()
+        Dim b As New Button With {.Image = New Bitmap(8, 8), .Tag = "ok", .Location = New Point(10, 10)}
+        Using f As Form = OnForm(b)
+            AddHandler b.MouseLeave, AddressOf OnMouseLeaveHoldButton
+            Raise(b, "OnMouseLeave", EventArgs.Empty)
+            Assert.Equal("ok", b.Tag)
         End Using
     End Sub
 

@@ -37,8 +37,10 @@ Public Class ThemeTests
     End Sub
 
     <Fact>
-    Public Sub AColoursXmlThatDoesNotParseLeavesTheBuiltInColours()
+    Public Sub AColoursXmlThatDoesNotParseOrHasABadColourLeavesTheBuiltInColours()
         Dim theme As BrilariaTheme = FreshTheme("<Theme><App BackColor=""1,2,3""")
+        Assert.Equal(Color.FromArgb(255, 255, 255), theme.GetColor(Of BrilariaLabel)("BackColor"))
+        theme = FreshTheme("<Theme><App BackColor=""1,2,3"" ForeColor=""none""/></Theme>")
         Assert.Equal(Color.FromArgb(255, 255, 255), theme.GetColor(Of BrilariaLabel)("BackColor"))
     End Sub
 End Class
