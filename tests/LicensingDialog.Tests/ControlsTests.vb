@@ -131,7 +131,8 @@ Public Class ControlsTests
             controls(i).Text = "WWWWWW"
             controls(i).SetBounds(10, 10 + 30 * i, 120, 24)
         Next
-        ' The first and last columns that hold dark text, right of the box where there is one.
+        ' How far apart the first and last columns holding dark text are, right of the box where
+        ' there is one.
         Dim ink = Function(c As Control)
                       Dim bmp As Bitmap = Painted(c)
                       Dim left As Integer = If(TypeOf c Is Label, 0, 16)
