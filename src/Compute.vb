@@ -1,5 +1,3 @@
-Imports vbLibGlobals
-
 ''' <summary>
 ''' Packs strings of "0"/"1" characters six bits per printable character, and unpacks them.
 ''' </summary>

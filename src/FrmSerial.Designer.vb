@@ -1,5 +1,3 @@
-Imports vbLibGlobals
-
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FrmSerial
     Inherits System.Windows.Forms.Form

@@ -1,6 +1,3 @@
-Imports sdlExterns
-Imports vbLibGlobals
-
 ''' <summary>
 ''' Dialog that reads a four-part serial, has the native library validate it, and shows the request
 ''' code and this machine's fingerprint in FrmRegDlg.

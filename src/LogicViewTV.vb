@@ -3,7 +3,6 @@ Imports System.Drawing.Drawing2D
 Imports System.Drawing.Text
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms.VisualStyles
-Imports System.Windows.Forms.VisualStyles.TreeViewItemState
 
 Public Class LogicViewTV
     Public Enum IMAGE_INDEX
