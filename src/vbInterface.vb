@@ -552,7 +552,7 @@ Module vbInterface
             Dim b = CType(ctl, Button)
             FormatFormButton(b, False)
             ctl = b
-        ElseIf type.Name = GetType(VisualStyles.VisualStyleElement.ToolBar.SplitButton).Name Then
+        ElseIf type.Name = GetType(SplitButton).Name Then
             Dim b = CType(ctl, Button)
             FormatFormButton(b, True)
             ctl = b
