@@ -65,7 +65,7 @@ Public Class BrilariaCheckBox
         ' An 11×11 box 2 px from the left, roughly centred. For a height of 20 its top is at 10-5
         ' = 5.
         Dim rec As New Rectangle(New Point( _
-            CInt(Me.ClientRectangle.X) + 2, CInt(Me.ClientRectangle.Height / 2) - 5), New Size(11, 11))
+            Me.ClientRectangle.X + 2, CInt(Me.ClientRectangle.Height / 2) - 5), New Size(11, 11))
         Using boxBrush As New SolidBrush(boxColor), backBrush As New SolidBrush(Me.BackColor)
             g.FillRectangle(boxBrush, rec)
             ' Shrinking by 1 px per side leaves a 1 px border in boxColor around a 9×9 interior.
@@ -300,8 +300,8 @@ Friend Class ListViewItemComparer
         Dim vx As ListViewItem = DirectCast(x, ListViewItem)
         Dim vy As ListViewItem = DirectCast(y, ListViewItem)
         ' An item with fewer sub-items than the column sorts as an empty string.
-        Dim textA As String = If(vx.SubItems.Count > col, (DirectCast(x, ListViewItem)).SubItems(col).Text, "")
-        Dim textB As String = If(vy.SubItems.Count > col, (DirectCast(y, ListViewItem)).SubItems(col).Text, "")
+        Dim textA As String = If(vx.SubItems.Count > col, vx.SubItems(col).Text, "")
+        Dim textB As String = If(vy.SubItems.Count > col, vy.SubItems(col).Text, "")
 
         If IsNumeric(textA) And IsNumeric(textB) Then
             returnVal = CDbl(textA).CompareTo(CDbl(textB))

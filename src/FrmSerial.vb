@@ -42,7 +42,7 @@ Public Class FrmSerial
         Catch ex As Exception
             ' On failure serverpath may still be Nothing, and the language lookup below runs
             ' anyway.
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
 
         End Try
 

@@ -266,8 +266,8 @@ Public Class LogicViewTV
         End Select
 
         Dim machineImage As Image = vbLib.GetImage(imageKey, vbLib.getClientPath() & "OEM\Resources\Icon\")
-        Dim machineLeft As Integer = CType(node.Bounds().X - ImageList.ImageSize.Width - 3, Integer)
-        graphics.DrawImage(machineImage, machineLeft, CType(node.Bounds().Y, Integer), 16, 16)
+        Dim machineLeft As Integer = node.Bounds().X - ImageList.ImageSize.Width - 3
+        graphics.DrawImage(machineImage, machineLeft, node.Bounds().Y, 16, 16)
     End Sub
 
     Private Function GetDescriptionForNode(ByVal node As TreeNode) As String

@@ -185,7 +185,7 @@ Module UseDavMsgBox
             Label1.Top += (offset \ 6)
             Label1.Height = CInt(dim1.Height) + 10
             Label1.Width = CInt(dim1.Width) + 5
-            Dim wLabel1 As Integer = CInt(max(Of Integer)(CInt(dim1.Width) + offset, 36))
+            Dim wLabel1 As Integer = max(Of Integer)(CInt(dim1.Width) + offset, 36)
             Dim wText As Integer = CInt(dim2.Width) + 32
             ' Worked example: message 200 wide with offset 40 gives wLabel1 = 240, and a 150-wide
             ' text gives wText = 182. Then OK.Left = (36 + 240) \ 2 - 44 = 94, and the form width

@@ -163,7 +163,7 @@ Module vbInterface
             .Height = cButtonH
             .BackColor = Color.LightSlateGray
             .FlatStyle = FlatStyle.Flat
-            .Font = New Font(m_sFontName, CSng(9.75), FontStyle.Bold)
+            .Font = New Font(m_sFontName, 9.75F, FontStyle.Bold)
             .ForeColor = Color.White
             .FlatAppearance.MouseDownBackColor = Color.DeepSkyBlue
             .FlatAppearance.MouseOverBackColor = Color.DodgerBlue
