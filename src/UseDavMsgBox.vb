@@ -139,9 +139,7 @@ Module UseDavMsgBox
             ' ShowDialog, because centring uses them here.
             Me.Icon = vbLib.UseThisIcon
             Me.TopMost = True
-            Dim pos As Point = Me.Location
-            SetLocation(pos, Width, Height)
-            Me.Location = pos
+            SetLocation(Me.Location, Width, Height)
             Label1.BackColor = Color.Transparent
         End Sub
         ''' <summary>

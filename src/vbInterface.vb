@@ -456,7 +456,7 @@ Module vbInterface
     ''' <summary>
     ''' Order matters. The border is removed first, then the title bar and resize grip are added, so
     ''' FormatControls also walks those new controls. The rounded region is applied last, at the
-    ''' final size. The CObj round-trip lets the generic T be passed ByRef as a Form.
+    ''' final size.
     ''' </summary>
     Public Sub FormatForm(Of T As Form)(ByRef f As T, Optional ByVal fPicture As Image = Nothing, Optional ByVal resize As Boolean = False, Optional ByVal toolbar As ToolBar = ToolBar.NONE)
         m_cFormColor = m_UITheme.GetColor(Of Form)("BackColor")
@@ -468,9 +468,7 @@ Module vbInterface
                 AddResizeIcon(Of T)(f)
             End If
             FormatControls(Of T)(f)
-            Dim fo = DirectCast(CObj(f), Form)
-            FormRoundBorders(fo)
-            f = DirectCast(CObj(fo), T)
+            FormRoundBorders(f)
             ' Keeps the control named "titleName" in step with the form's Text.
             AddHandler .TextChanged, AddressOf TitleChanged
         End With
@@ -513,92 +511,51 @@ Module vbInterface
         ' Types are matched by their short Name, not by identity. A subclass with a different name
         ' gets no styling, but it is still translated below.
         If type.Name = GetType(Panel).Name OrElse type.Name = GetType(TableLayoutPanel).Name OrElse type.Name = GetType(FlowLayoutPanel).Name Then
-            Dim p = CType(ctl, Panel)
-            FormatPanel(p)
-            ctl = p
+            FormatPanel(ctl)
         ElseIf type.Name = GetType(ListView).Name OrElse type.Name = GetType(BrilariaListView).Name Then
-            Dim lv = CType(ctl, ListView)
-            FormatListView(lv)
-            ctl = lv
+            FormatListView(ctl)
         ElseIf type.Name = GetType(BrilariaLabel).Name Then
-            Dim l As BrilariaLabel = CType(ctl, BrilariaLabel)
-            FormatDavLabel(l)
-            ctl = l
+            FormatDavLabel(ctl)
         ElseIf type.Name = GetType(Label).Name Then
-            Dim l = CType(ctl, Label)
-            FormatLabel(l)
-            ctl = l
+            FormatLabel(ctl)
         ElseIf type.Name = GetType(ComboBox).Name Then
-            Dim cb = CType(ctl, ComboBox)
-            FormatComboBox(cb)
-            ctl = cb
+            FormatComboBox(ctl)
         ElseIf type.Name = GetType(CheckBox).Name Then
-            Dim cb = CType(ctl, CheckBox)
-            FormatCheckBox(cb)
-            ctl = cb
+            FormatCheckBox(ctl)
         ElseIf type.Name = GetType(BrilariaCheckBox).Name Then
-            Dim cb = CType(ctl, BrilariaCheckBox)
-            FormatDavCheckBox(cb)
-            ctl = cb
+            FormatDavCheckBox(ctl)
         ElseIf type.Name = GetType(MonthCalendar).Name Then
-            Dim mc = CType(ctl, MonthCalendar)
-            FormatMonthCalendar(mc)
-            ctl = mc
+            FormatMonthCalendar(ctl)
         ElseIf type.Name = GetType(NumericUpDown).Name Then
             FormatNumericUpDown(ctl)
         ElseIf type.Name = GetType(TextBox).Name Then
             FormatTextBox(ctl)
         ElseIf type.Name = GetType(Button).Name Then
-            Dim b = CType(ctl, Button)
-            FormatFormButton(b, False)
-            ctl = b
+            FormatFormButton(ctl, False)
         ElseIf type.Name = GetType(SplitButton).Name Then
-            Dim b = CType(ctl, Button)
-            FormatFormButton(b, True)
-            ctl = b
+            FormatFormButton(ctl, True)
         ElseIf type.Name = GetType(DavRadioButton).Name Then
-            Dim rb = CType(ctl, DavRadioButton)
-            FormatDavRadioButton(rb)
-            ctl = rb
+            FormatDavRadioButton(ctl)
         ElseIf type.Name = GetType(RadioButton).Name Then
-            Dim rb = CType(ctl, RadioButton)
-            FormatRadioButton(rb)
-            ctl = rb
+            FormatRadioButton(ctl)
         ElseIf type.Name = GetType(DataGrid).Name Then
-            Dim dg = CType(ctl, DataGrid)
-            FormatDatagrid(dg)
-            ctl = dg
+            FormatDatagrid(ctl)
         ElseIf type.Name = GetType(TabControl).Name Then
-            Dim tc = CType(ctl, TabControl)
-            FormatTabControl(tc)
-            ctl = tc
+            FormatTabControl(ctl)
         ElseIf type.Name = GetType(BrilariaTabControl).Name Then
-            Dim tc = CType(ctl, TabControl)
-            FormatTabControl(tc)
+            FormatTabControl(ctl)
         ElseIf type.Name = GetType(TrackBar).Name Then
-            Dim tb = CType(ctl, TrackBar)
-            FormatTrackBar(tb)
-            ctl = tb
+            FormatTrackBar(ctl)
         ElseIf type.Name = GetType(BrilariaGroupBox).Name Then
-            Dim gb = CType(ctl, BrilariaGroupBox)
-            FormatDavGroupBox(gb)
-            ctl = gb
+            FormatDavGroupBox(ctl)
         ElseIf type.Name = GetType(GroupBox).Name Then
-            Dim gb = CType(ctl, GroupBox)
-            FormatGroupBox(gb)
-            ctl = gb
+            FormatGroupBox(ctl)
         ElseIf type.Name = GetType(SplitContainer).Name Then
-            Dim sp = CType(ctl, SplitContainer)
-            FormatSplitContainer(sp)
-            ctl = sp
+            FormatSplitContainer(ctl)
         ElseIf type.Name = GetType(PictureBox).Name Then
-            Dim pb = CType(ctl, PictureBox)
-            FormatPictureBox(pb)
-            ctl = pb
+            FormatPictureBox(ctl)
         ElseIf type.Name = GetType(LogicViewTV).Name Then
-            Dim lv = CType(ctl, LogicViewTV)
-            FormatLogicViewTV(lv)
-            ctl = lv
+            FormatLogicViewTV(ctl)
         End If
         ' Runs for every control, including those no branch matched.
         ApplyCustomTranslateIfExists(ctl)
@@ -1395,10 +1352,7 @@ Module vbInterface
         With PictureBox
             ' Tag holds the image name. When the lookup returns Nothing, the picture is left
             ' unchanged.
-            Dim name As String = .Tag
-            Dim native As Image = GetImage(name, getClientPath() + "OEM\Resources\PictureBox\")
-            .Tag = name
-            Dim img As Image = native
+            Dim img As Image = GetImage(.Tag, getClientPath() + "OEM\Resources\PictureBox\")
             If Not IsNothing(img) Then
                 ' A box already showing a background image has that image replaced; otherwise
                 ' Image is set.
