@@ -173,8 +173,7 @@ Public Class BrilariaTheme
         ' Expects "R,G,B", for example "255,163,0". Fewer than three parts throws, parts after the
         ' third are ignored, and alpha is always opaque.
         Dim rgb() As String = str.Split(","c)
-        Dim ret As Color = Color.FromArgb(CType(rgb(0), Integer), CType(rgb(1), Integer), CType(rgb(2), Integer))
-        Return ret
+        Return Color.FromArgb(CType(rgb(0), Integer), CType(rgb(1), Integer), CType(rgb(2), Integer))
     End Function
 
 #End Region

@@ -28,9 +28,7 @@ Public Class BrilariaThemeConverter
     Public Function ConvertToString(value As Object) As String
         Dim theme As BrilariaTheme = DirectCast(value, BrilariaTheme)
 
-        Dim colConv As New ColorConverter()
-
-        Return String.Format("Black")
+        Return "Black"
     End Function
 
     Public Overrides Function CanConvertFrom(context As System.ComponentModel.ITypeDescriptorContext, sourceType As System.Type) As Boolean
@@ -58,12 +56,7 @@ Public Class BrilariaThemeConverter
             Throw New ArgumentException("Exactly six (6) colors are needed")
         End If
         Try
-            Dim t As BrilariaTheme = BrilariaTheme.Instance
-
-            Dim color As New ColorConverter()
-
-
-            Return t
+            Return BrilariaTheme.Instance
         Catch ex As Exception
             Throw New ArgumentException("Could not convert the value")
         End Try
@@ -78,9 +71,7 @@ Public Class BrilariaThemeConverter
     ''' the shared instance, and propertyValues is ignored.
     ''' </summary>
     Public Overrides Function CreateInstance(context As System.ComponentModel.ITypeDescriptorContext, propertyValues As System.Collections.IDictionary) As Object
-        Dim t As BrilariaTheme = BrilariaTheme.Instance
-
-        Return t
+        Return BrilariaTheme.Instance
     End Function
 
 

@@ -33,8 +33,6 @@ Public Class DavTextBoxWrapper
         Me.Height = If(textbox.Multiline, textbox.Height + 2 * innerPadding, 20)
         Me.Width = textbox.Width
         textbox.BorderStyle = BorderStyle.None
-        Dim textHeight As Integer = TextRenderer.MeasureText("Lorem", Me.Font).Height
-        Dim bottomPadding As Integer = Me.Height - textHeight - 2 * innerPadding
         ' The box sits at (4,3) and is 8 px narrower than the wrapper: a 200 px wrapper gives
         ' a 192 px box.
         textbox.Location = New Point(innerPadding + 2, innerPadding + 1)
@@ -123,7 +121,6 @@ Public Class DavTextBoxWrapper
         ' The handler is detached while restyling so these BackColor assignments do not
         ' reenter BackgroundChangedTB. It is attached again at the end.
         RemoveHandler textbox.BackColorChanged, AddressOf BackgroundChangedTB
-        Dim originalColor As Color = m_UITheme.GetColor(Of TextBox)("BackColor")
         With textbox
             If Not .Enabled Then
                 .BackColor = m_UITheme.GetColor(Of TextBox)("DisabledBackColor")

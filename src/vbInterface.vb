@@ -691,8 +691,7 @@ Module vbInterface
     'Maximize/Minimize when double click
     Private Sub RestoreWindow(ByRef f As Form)
 
-        Dim pictureBoxIndex As Integer = -1
-        pictureBoxIndex = f.Controls.IndexOfKey("IconResize")
+        Dim pictureBoxIndex As Integer = f.Controls.IndexOfKey("IconResize")
         If f.WindowState = FormWindowState.Maximized Then
             f.WindowState = FormWindowState.Normal
             If pictureBoxIndex > -1 Then
@@ -1165,7 +1164,6 @@ Module vbInterface
 
 #Region "ListView"
     Public Sub FormatListView(ByRef lv As ListView)
-        Dim width As Integer = SystemInformation.VerticalScrollBarWidth
         With lv
             .BorderStyle = BorderStyle.None
             .BackColor = m_UITheme.GetColor(Of ListView)("BackColor")
@@ -1187,7 +1185,6 @@ Module vbInterface
         If lv.Columns.Count = 0 Then Return
 
         Dim totalSize As Integer = 0
-        Dim lastWidth As Integer = 0
 
         For Each c As ColumnHeader In lv.Columns
             totalSize += c.Width
@@ -1205,12 +1202,10 @@ Module vbInterface
     End Sub
 
     Private Sub DrawLVItem(sender As Object, e As DrawListViewItemEventArgs)
-        Dim lv As ListView = DirectCast(sender, ListView)
         e.DrawDefault = True
     End Sub
 
     Private Sub DrawLVSubItem(sender As Object, e As DrawListViewSubItemEventArgs)
-        Dim lv As ListView = DirectCast(sender, ListView)
         e.DrawDefault = True
     End Sub
 

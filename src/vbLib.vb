@@ -794,11 +794,9 @@ Module vbLib
         Dim red As Integer
         Dim green As Integer
         Dim blue As Integer
-        Dim color As Long
-        color = colorvb
-        red = (color And 16711680) \ 65536
-        green = (color And 65280) \ 256
-        blue = (color And 255)
+        red = (colorvb And 16711680) \ 65536
+        green = (colorvb And 65280) \ 256
+        blue = (colorvb And 255)
         Return red.ToString + ";" + green.ToString + ";" + blue.ToString
     End Function
 
@@ -1209,7 +1207,6 @@ Module vbLib
                 Return str
             End Try
 
-            Dim actualStr As String
             Dim replaceStr As String
 
             For Each tmpStr As String In split
