@@ -237,19 +237,18 @@ Public Class BrilariaTabControl
         tr.Height += 2
         tr.Width += 1
 
-        ' Arcs use a 2*diameter box, so this value is the corner radius in pixels.
-        Dim diameter As Integer = 4
+        Dim radius As Integer = 4
 
         'left
-        path.AddLine(tr.X, tr.Bottom, tr.X, tr.Y + diameter)
-        path.AddArc(tr.X, tr.Y, diameter * 2, diameter * 2, 180, 90)
+        path.AddLine(tr.X, tr.Bottom, tr.X, tr.Y + radius)
+        path.AddArc(tr.X, tr.Y, radius * 2, radius * 2, 180, 90)
 
         'top
-        path.AddLine(tr.X + diameter, tr.Y, tr.Right - diameter, tr.Y)
-        path.AddArc((tr.Right - (diameter * 2)), tr.Y, diameter * 2, diameter * 2, 270, 90)
+        path.AddLine(tr.X + radius, tr.Y, tr.Right - radius, tr.Y)
+        path.AddArc((tr.Right - (radius * 2)), tr.Y, radius * 2, radius * 2, 270, 90)
 
         'right
-        path.AddLine(tr.Right, tr.Y + diameter, tr.Right, tr.Bottom)
+        path.AddLine(tr.Right, tr.Y + radius, tr.Right, tr.Bottom)
         ' Runs from the tab's right edge around the page and back to the tab's left. CloseFigure
         ' then joins it to the tab's bottom-left corner.
         path.AddLine(tr.Right, r.Y, r.Right, r.Y)
@@ -269,27 +268,26 @@ Public Class BrilariaTabControl
 
         ' The first tab is trimmed so it never starts left of its page's X.
         If index = 0 AndAlso r.Right > 0 Then
-            Dim tpRightPoint As Integer = TabPages(index).Bounds.X
-            If r.X < tpRightPoint Then
-                r.Width -= (tpRightPoint - r.X)
-                r.X = tpRightPoint
+            Dim pageLeft As Integer = TabPages(index).Bounds.X
+            If r.X < pageLeft Then
+                r.Width -= (pageLeft - r.X)
+                r.X = pageLeft
             End If
         End If
 
-        ' The arc box is 2*diameter, so tab corners here have a radius of 1 px.
-        Dim diameter As Integer = 1
+        Dim radius As Integer = 1
 
 
         'left
-        path.AddLine(r.X, r.Bottom, r.X, r.Y + diameter)
-        path.AddArc(r.X, r.Y, diameter * 2, diameter * 2, 180, 90)
+        path.AddLine(r.X, r.Bottom, r.X, r.Y + radius)
+        path.AddArc(r.X, r.Y, radius * 2, radius * 2, 180, 90)
 
         'top
-        path.AddLine(r.X + diameter, r.Y, r.Right - diameter, r.Y)
-        path.AddArc((r.Right - (diameter * 2)), r.Y, diameter * 2, diameter * 2, 270, 90)
+        path.AddLine(r.X + radius, r.Y, r.Right - radius, r.Y)
+        path.AddArc((r.Right - (radius * 2)), r.Y, radius * 2, radius * 2, 270, 90)
 
         'right
-        path.AddLine(r.Right, r.Y + diameter, r.Right, r.Bottom)
+        path.AddLine(r.Right, r.Y + radius, r.Right, r.Bottom)
         path.CloseFigure()
 
         Return path

@@ -369,14 +369,14 @@ Public Class BrilariaNumericUpDownWrapper
         nud.Size = New Size(Me.Width - 2 * padding, nud.Height)
 
         AddHandler nud.EnabledChanged, AddressOf EnableChangedNumUpDown
-        AddHandler nud.TextChanged, AddressOf TextChangedTB
-        AddHandler nud.VisibleChanged, AddressOf VisibleChangedTB
+        AddHandler nud.TextChanged, AddressOf TextChangedNumUpDown
+        AddHandler nud.VisibleChanged, AddressOf VisibleChangedNumUpDown
         Me.Controls.Add(nud)
 
         Me.Invalidate(True)
     End Sub
 
-    Private Sub TextChangedTB(sender As Object, e As EventArgs)
+    Private Sub TextChangedNumUpDown(sender As Object, e As EventArgs)
         Me.Invalidate(True)
     End Sub
 
@@ -421,7 +421,7 @@ Public Class BrilariaNumericUpDownWrapper
         Invalidate(True)
     End Sub
 
-    Private Sub VisibleChangedTB(sender As Object, e As EventArgs)
+    Private Sub VisibleChangedNumUpDown(sender As Object, e As EventArgs)
         Dim nud As NumericUpDown = DirectCast(sender, NumericUpDown)
         SetNumericUpDownDisableStyle(nud)
         Invalidate(True)

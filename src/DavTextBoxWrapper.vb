@@ -70,19 +70,19 @@ Public Class DavTextBoxWrapper
         ' 3.
         r.Width -= 2
         r.Height -= 1
-        Dim diameter As Integer = 3
+        Dim radius As Integer = 3
         'left
-        path.AddLine(r.X, r.Bottom - diameter, r.X, r.Y + diameter)
-        path.AddArc(r.X, r.Y, diameter * 2, diameter * 2, 180, 90)
+        path.AddLine(r.X, r.Bottom - radius, r.X, r.Y + radius)
+        path.AddArc(r.X, r.Y, radius * 2, radius * 2, 180, 90)
         'top
-        path.AddLine(r.X + diameter, r.Y, r.Right - diameter, r.Y)
-        path.AddArc((r.Right - (diameter * 2)), r.Y, diameter * 2, diameter * 2, 270, 90)
+        path.AddLine(r.X + radius, r.Y, r.Right - radius, r.Y)
+        path.AddArc((r.Right - (radius * 2)), r.Y, radius * 2, radius * 2, 270, 90)
         'right
-        path.AddLine(r.Right, r.Y + diameter, r.Right, r.Bottom - diameter)
-        path.AddArc((r.Right - (diameter * 2)), (r.Bottom - (diameter * 2)), diameter * 2, diameter * 2, 0, 90)
+        path.AddLine(r.Right, r.Y + radius, r.Right, r.Bottom - radius)
+        path.AddArc((r.Right - (radius * 2)), (r.Bottom - (radius * 2)), radius * 2, radius * 2, 0, 90)
         'Bottom
-        path.AddLine(r.Right - diameter, r.Bottom, r.X + diameter, r.Bottom)
-        path.AddArc(r.X, r.Bottom - (diameter * 2), diameter * 2, diameter * 2, 90, 90)
+        path.AddLine(r.Right - radius, r.Bottom, r.X + radius, r.Bottom)
+        path.AddArc(r.X, r.Bottom - (radius * 2), radius * 2, radius * 2, 90, 90)
         path.CloseFigure()
         Return path
     End Function

@@ -134,7 +134,7 @@ Module UseDavMsgBox
 
         Public Sub MakeRefreshedStep()
         End Sub
-        Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Private Sub frmDavMsgBox_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
             ' Width and Height must already be set by one of the layout methods before Show or
             ' ShowDialog, because centring uses them here.
             Me.Icon = vbLib.UseThisIcon
@@ -174,10 +174,10 @@ Module UseDavMsgBox
             Me.Text = title
             Me.OK.Text = vbLib.GetString("button.ok", True)
             Me.Label1.Text = msg
-            Dim dim1 As SizeF = getWidth(msg, Me.Label1.Font)
+            Dim dim1 As SizeF = getTextSize(msg, Me.Label1.Font)
             ' Unlike the other layouts, this measures the message with the form font, not the
             ' title.
-            Dim dim2 As SizeF = getWidth(msg, Me.Font)
+            Dim dim2 As SizeF = getTextSize(msg, Me.Font)
 
             Label1.Left += offset
             Label1.Top += (offset \ 6)
@@ -212,8 +212,8 @@ Module UseDavMsgBox
             Me.Text = title
             Me.OK.Text = vbLib.GetString("button.ok", True)
             Me.Label1.Text = msg
-            Dim dim1 As SizeF = getWidth(msg, Me.Label1.Font)
-            Dim dim2 As SizeF = getWidth(title, Me.Font)
+            Dim dim1 As SizeF = getTextSize(msg, Me.Label1.Font)
+            Dim dim2 As SizeF = getTextSize(title, Me.Font)
 
             ' Label1 is moved relative to where it already is, so a second layout call on the same
             ' form indents it twice. Every caller here creates a new form for each message.
@@ -244,8 +244,8 @@ Module UseDavMsgBox
             Me.OK.Text = vbLib.GetString("button.ok", True)
             Me.Cancel.Text = vbLib.GetString("button.cancel", True)
             Me.Label1.Text = msg
-            Dim dim1 As SizeF = getWidth(msg, Me.Label1.Font)
-            Dim dim2 As SizeF = getWidth(title, Me.Font)
+            Dim dim1 As SizeF = getTextSize(msg, Me.Label1.Font)
+            Dim dim2 As SizeF = getTextSize(title, Me.Font)
             Label1.Left += offset
             Label1.Top += (offset / 6)
             Label1.Height = (dim1.Height + 10)
@@ -275,8 +275,8 @@ Module UseDavMsgBox
             Me.OK.Text = vbLib.GetString("button.yes", True)
             Me.Cancel.Text = vbLib.GetString("button.no", True)
             Me.Label1.Text = msg
-            Dim dim1 As SizeF = getWidth(msg, Me.Label1.Font)
-            Dim dim2 As SizeF = getWidth(title, Me.Font)
+            Dim dim1 As SizeF = getTextSize(msg, Me.Label1.Font)
+            Dim dim2 As SizeF = getTextSize(title, Me.Font)
             Label1.Left += offset
             Label1.Top += (offset / 6)
             Label1.Height = (dim1.Height + 10)
@@ -313,8 +313,8 @@ Module UseDavMsgBox
             Me.Cancel.Text = vbLib.GetString("button.retry", True)
             Me.Label1.Text = msg
             reset = True
-            Dim dim1 As SizeF = getWidth(msg, Me.Label1.Font)
-            Dim dim2 As SizeF = getWidth(title, Me.Font)
+            Dim dim1 As SizeF = getTextSize(msg, Me.Label1.Font)
+            Dim dim2 As SizeF = getTextSize(title, Me.Font)
             Label1.Left += offset
             Label1.Top += (offset / 6)
             Label1.Height = (dim1.Height + 10)
@@ -343,8 +343,8 @@ Module UseDavMsgBox
             Me.Label1.Visible = True
             Me.Text = title
             Me.Label1.Text = msg
-            Dim dim1 As SizeF = getWidth(msg, Me.Label1.Font)
-            Dim dim2 As SizeF = getWidth(title, Me.Font)
+            Dim dim1 As SizeF = getTextSize(msg, Me.Label1.Font)
+            Dim dim2 As SizeF = getTextSize(title, Me.Font)
             Label1.Left += offset
             Label1.Top += (offset / 4)
             Label1.Height = (dim1.Height + 10)
@@ -375,7 +375,7 @@ Module UseDavMsgBox
         ''' MeasureString returns a fractional size. Callers round it when assigning to Integer
         ''' sizes.
         ''' </summary>
-        Public Function getWidth(ByVal text As String, ByVal font As Font) As SizeF
+        Public Function getTextSize(ByVal text As String, ByVal font As Font) As SizeF
             Using g As Graphics = Me.CreateGraphics
                 Return g.MeasureString(text, font)
             End Using

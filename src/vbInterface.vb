@@ -1063,11 +1063,11 @@ Module vbInterface
         If cb.DropDownStyle = ComboBoxStyle.DropDownList Then Return 'Ignore UI of combobox boxes
         With cb
             SetComboBoxDisableStyle(cb)
-            AddHandler .EnabledChanged, AddressOf EnableChangedGB
+            AddHandler .EnabledChanged, AddressOf EnableChangedComboBox
         End With
     End Sub
 
-    Private Sub EnableChangedGB(sender As Object, e As EventArgs)
+    Private Sub EnableChangedComboBox(sender As Object, e As EventArgs)
         Dim cb As ComboBox = DirectCast(sender, ComboBox)
         SetComboBoxDisableStyle(cb)
     End Sub
