@@ -823,7 +823,7 @@ Module vbLib
             num = AvoidBadNumbersCode(num)
 
             'ENCRIPTAMOS UTILIZANDO LOS YA CALCULADOS WEIGHTS
-            num += weightsPwd(i Mod 10)
+            num += weightsPwd(i Mod weightsPwd.Length)
 
             num = AvoidBadNumbersCode(num)
 
@@ -845,7 +845,7 @@ Module vbLib
             num = AvoidBadNumbersCode(num)
 
             'DESENCRIPTAMOS CON WEIGHTS
-            num -= weightsPwd(i Mod 10)
+            num -= weightsPwd(i Mod weightsPwd.Length)
 
             num = AvoidBadNumbersCode(num)
 
