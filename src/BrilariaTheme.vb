@@ -169,7 +169,7 @@ Public Class BrilariaTheme
 
     End Function
     
-    Private Shadows Function ColorFromString(str As String) As Color
+    Private Function ColorFromString(str As String) As Color
         ' Expects "R,G,B", for example "255,163,0". Fewer than three parts throws, parts after the
         ' third are ignored, and alpha is always opaque.
         Dim rgb() As String = str.Split(","c)
@@ -245,10 +245,10 @@ Public Class BrilariaTheme
         Const Bordercolor As String = "BorderColor"
     End Structure
     Public Enum ButtonState As Integer
-        [NORMAL] = 0
-        [HOVER] = 1
-        [CLICKED] = 2
-        [DISABLED] = 3
+        NORMAL = 0
+        HOVER = 1
+        CLICKED = 2
+        DISABLED = 3
     End Enum
 #End Region
 

@@ -74,7 +74,7 @@ Public Class BrilariaCheckBox
             rec.Width -= 2
             rec.Height -= 2
             g.FillRectangle(backBrush, rec)
-            If ([Checked]) Then
+            If Checked Then
                 ' For a checked box, a further 2 px inset leaves a 5×5 mark.
                 rec.X += 2
                 rec.Y += 2
@@ -267,7 +267,6 @@ Public Class BrilariaListView
                 Return
             Case Else
                 MyBase.WndProc(m)
-                Exit Select
         End Select
     End Sub
 
@@ -308,7 +307,7 @@ Friend Class ListViewItemComparer
         ElseIf IsDate(textA) And IsDate(textB) Then
             returnVal = Date.Parse(textA).CompareTo(Date.Parse(textB))
         Else
-            returnVal = [String].Compare(textA, textB)
+            returnVal = String.Compare(textA, textB)
         End If
 
         ' Descending negates the ascending result.
