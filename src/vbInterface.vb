@@ -540,9 +540,7 @@ Module vbInterface
             FormatRadioButton(ctl)
         ElseIf type.Name = GetType(DataGrid).Name Then
             FormatDatagrid(ctl)
-        ElseIf type.Name = GetType(TabControl).Name Then
-            FormatTabControl(ctl)
-        ElseIf type.Name = GetType(BrilariaTabControl).Name Then
+        ElseIf type.Name = GetType(TabControl).Name OrElse type.Name = GetType(BrilariaTabControl).Name Then
             FormatTabControl(ctl)
         ElseIf type.Name = GetType(TrackBar).Name Then
             FormatTrackBar(ctl)
